@@ -1,0 +1,147 @@
+Namespace App.Dialogs
+	<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+	Partial Friend Class AboutDialog
+		Inherits System.Windows.Forms.Form
+
+		'Form overrides dispose to clean up the component list.
+		<System.Diagnostics.DebuggerNonUserCode()> _
+		Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+			Try
+				If disposing Then
+					If components IsNot Nothing Then
+						components.Dispose()
+					End If
+				End If
+			Finally
+				MyBase.Dispose(disposing)
+			End Try
+		End Sub
+
+		'Required by the Windows Form Designer
+		Private components As System.ComponentModel.IContainer
+
+		'NOTE: The following procedure is required by the Windows Form Designer
+		'It can be modified using the Windows Form Designer.  
+		'Do not modify it using the code editor.
+		<System.Diagnostics.DebuggerStepThrough()> _
+		Private Sub InitializeComponent()
+			Dim CResource As New System.ComponentModel.ComponentResourceManager(GetType(AboutDialog))
+			Me.PicIco = New System.Windows.Forms.PictureBox
+			Me.LabVersion = New System.Windows.Forms.Label
+			Me.ButOK = New System.Windows.Forms.Button
+			Me.LabMessage = New System.Windows.Forms.Label
+			Me.LabWeb = New System.Windows.Forms.Label
+			Me.LabMail = New System.Windows.Forms.Label
+			Me.LabProduct = New System.Windows.Forms.Label
+			CType(Me.PicIco, System.ComponentModel.ISupportInitialize).BeginInit()
+			Me.SuspendLayout()
+			'
+			'PicIco
+			'
+			Me.PicIco.Image = CType(CResource.GetObject("P000.Ico"), System.Drawing.Image)
+			Me.PicIco.Location = New System.Drawing.Point(12, 9)
+			Me.PicIco.Name = "P000.PicIco"
+			Me.PicIco.Size = New System.Drawing.Size(32, 32)
+			Me.PicIco.TabIndex = 0
+			Me.PicIco.TabStop = False
+			'
+			'LabVersion
+			'
+			Me.LabVersion.AutoSize = True
+			Me.LabVersion.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!)
+			Me.LabVersion.Location = New System.Drawing.Point(51, 74)
+			Me.LabVersion.Name = "P003.LabVersion"
+			Me.LabVersion.Size = New System.Drawing.Size(116, 13)
+			Me.LabVersion.TabIndex = 2
+			Me.LabVersion.Text = "<Versione>"
+			'
+			'ButOK
+			'
+			Me.ButOK.Location = New System.Drawing.Point(206, 126)
+			Me.ButOK.Name = "P006.ButOK"
+			Me.ButOK.Size = New System.Drawing.Size(96, 24)
+			Me.ButOK.TabIndex = 0
+			Me.ButOK.Text = "OK"
+			Me.ButOK.UseVisualStyleBackColor = True
+			'
+			'LabMessage
+			'
+			Me.LabMessage.AutoSize = True
+			Me.LabMessage.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!)
+			Me.LabMessage.Location = New System.Drawing.Point(51, 93)
+			Me.LabMessage.Name = "P008.LabMessage"
+			Me.LabMessage.Size = New System.Drawing.Size(170, 13)
+			Me.LabMessage.TabIndex = 4
+			Me.LabMessage.Text = "<ragione sociale>"
+			'
+			'LabWeb
+			'
+			Me.LabWeb.AutoSize = True
+			Me.LabWeb.Cursor = System.Windows.Forms.Cursors.Hand
+			Me.LabWeb.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Underline)
+			Me.LabWeb.ForeColor = System.Drawing.Color.Blue
+			Me.LabWeb.Location = New System.Drawing.Point(51, 32)
+			Me.LabWeb.Name = "P009.LabWeb"
+			Me.LabWeb.Size = New System.Drawing.Size(169, 13)
+			Me.LabWeb.TabIndex = 6
+			Me.LabWeb.Text = "http://www.vendor.example/"
+			'
+			'LabMail
+			'
+			Me.LabMail.AutoSize = True
+			Me.LabMail.Cursor = System.Windows.Forms.Cursors.Hand
+			Me.LabMail.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Underline)
+			Me.LabMail.ForeColor = System.Drawing.Color.Blue
+			Me.LabMail.Location = New System.Drawing.Point(51, 53)
+			Me.LabMail.Name = "P012.LabMail"
+			Me.LabMail.Size = New System.Drawing.Size(115, 13)
+			Me.LabMail.TabIndex = 7
+			Me.LabMail.Text = "E-Mail support"
+			'
+			'LabProduct
+			'
+			Me.LabProduct.AutoSize = True
+			Me.LabProduct.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Bold)
+			Me.LabProduct.Location = New System.Drawing.Point(51, 9)
+			Me.LabProduct.Name = "P013.LabProduct"
+			Me.LabProduct.Size = New System.Drawing.Size(251, 13)
+			Me.LabProduct.TabIndex = 1
+			Me.LabProduct.Text = "<Nome Prodotto>"
+			'
+			'AboutDialog
+			'
+			Me.AcceptButton = Me.ButOK
+			Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
+			Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
+			Me.ClientSize = New System.Drawing.Size(312, 160)
+			Me.ControlBox = False
+			Me.Controls.Add(Me.LabMail)
+			Me.Controls.Add(Me.LabWeb)
+			Me.Controls.Add(Me.LabMessage)
+			Me.Controls.Add(Me.ButOK)
+			Me.Controls.Add(Me.LabVersion)
+			Me.Controls.Add(Me.LabProduct)
+			Me.Controls.Add(Me.PicIco)
+			Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedDialog
+			Me.MaximizeBox = False
+			Me.MinimizeBox = False
+			Me.Name = "C308409389a24a4dcf315d8ef37d7297e"
+			Me.ShowIcon = False
+			Me.ShowInTaskbar = False
+			Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen
+			Me.Text = "<Nome Prodotto>"
+			Me.TopMost = True
+			CType(Me.PicIco, System.ComponentModel.ISupportInitialize).EndInit()
+			Me.ResumeLayout(False)
+			Me.PerformLayout()
+
+		End Sub
+		Friend WithEvents PicIco As System.Windows.Forms.PictureBox
+		Friend WithEvents LabVersion As System.Windows.Forms.Label
+		Friend WithEvents ButOK As System.Windows.Forms.Button
+		Friend WithEvents LabMessage As System.Windows.Forms.Label
+		Friend WithEvents LabWeb As System.Windows.Forms.Label
+		Friend WithEvents LabMail As System.Windows.Forms.Label
+		Friend WithEvents LabProduct As System.Windows.Forms.Label
+	End Class
+End Namespace
