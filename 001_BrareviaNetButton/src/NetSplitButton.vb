@@ -299,9 +299,7 @@ Public Class NetSplitButton : Inherits Control : Implements IButtonControl
 
         If Not UseMnemonic Then
             sf.HotkeyPrefix = Drawing.Text.HotkeyPrefix.None
-        End If
-
-        If ShowKeyboardCues Then
+        ElseIf ShowKeyboardCues Then
             sf.HotkeyPrefix = Drawing.Text.HotkeyPrefix.Show
         Else
             sf.HotkeyPrefix = Drawing.Text.HotkeyPrefix.Hide
@@ -797,13 +795,13 @@ Public Class NetSplitButton : Inherits Control : Implements IButtonControl
 
             Case VisualStyles.PushButtonState.Hot
                 ' An unset MouseOverBackColor is derived from BackColor: dark colours brighten
-                ' by 1.2 and light ones darken by 0.9. Example: (200,200,200) has brightness
+                ' by 1.2 (capped at 255) and light ones darken by 0.9. Example: (200,200,200) has brightness
                 ' 0.78 and becomes (180,180,180); (50,60,70) becomes (60,72,84). The result is
                 ' fully opaque whatever BackColor's alpha.
                 If Color.Empty = FlatAppearance.MouseOverBackColor Then
                     Dim factor As Single = If(BackColor.GetBrightness < 0.5, 1.2F, 0.9F)
                     backBrush = New SolidBrush(Color.FromArgb( _
-                        CInt(factor * BackColor.R), CInt(factor * BackColor.G), CInt(factor * BackColor.B)))
+                        Math.Min(255, CInt(factor * BackColor.R)), Math.Min(255, CInt(factor * BackColor.G)), Math.Min(255, CInt(factor * BackColor.B))))
 
                 Else
                     backBrush = New SolidBrush(FlatAppearance.MouseOverBackColor)

@@ -87,7 +87,7 @@ Public NotInheritable Class NetSplitButtonAppearance
             ' layout or repaint.
             If Me._BorderColor = value Then Return
             Me._BorderColor = value
-            Me._Owner.RefreshBoundRectangle()
+            Me._Owner.SetVisualState()
             Me._Owner.Invalidate()
             ' Update paints now instead of waiting for the next paint message.
             Me._Owner.Update()
@@ -117,8 +117,8 @@ Public NotInheritable Class NetSplitButtonAppearance
             If Me._BorderSize = value Then Return
             Me._BorderSize = value
             ' Only the border size rebuilds the path; color changes skip this step.
-            Me._Owner.LoadPath()
-            Me._Owner.RefreshBoundRectangle()
+            Me._Owner.AutoSizeButtonText()
+            Me._Owner.SetVisualState()
             Me._Owner.Invalidate()
             Me._Owner.Update()
         End Set
@@ -143,7 +143,7 @@ Public NotInheritable Class NetSplitButtonAppearance
         Set(ByVal value As Color)
             If Me._MouseDownBackColor = value Then Return
             Me._MouseDownBackColor = value
-            Me._Owner.RefreshBoundRectangle()
+            Me._Owner.SetVisualState()
             Me._Owner.Invalidate()
             Me._Owner.Update()
         End Set
@@ -167,7 +167,7 @@ Public NotInheritable Class NetSplitButtonAppearance
         Set(ByVal value As Color)
             If Me._MouseOverBackColor = value Then Return
             Me._MouseOverBackColor = value
-            Me._Owner.RefreshBoundRectangle()
+            Me._Owner.SetVisualState()
             Me._Owner.Invalidate()
             Me._Owner.Update()
         End Set
