@@ -11,9 +11,9 @@ passed=0; failed=0; status=0
 for dll in tests/*/bin/Debug/net48/*.Tests.dll; do
   out=$(timeout 900 xvfb-run -a -s "-screen 0 1280x1024x24" mono "$runner" "$dll" -noshadow -parallel none 2>&1) || status=1
   echo "$out"
-  summary=$(grep -oE "Total: [0-9]+, Errors: [0-9]+, Failed: [0-9]+, Skipped: [0-9]+" <<<"$out" | tail -1)
+  summary=$(grep -oE "Total: [0-9]+(, Errors: [0-9]+, Failed: [0-9]+, Skipped: [0-9]+)?" <<<"$out" | tail -1)
   [ -n "$summary" ] || { status=1; echo "no summary for $dll"; continue; }
-  read -r total errors fails skipped <<<"$(grep -oE "[0-9]+" <<<"$summary" | tr '\n' ' ')"
+  read -r total errors fails skipped <<<"$(grep -oE "[0-9]+" <<<"$summary" | tr '\n' ' ') 0 0 0"
   passed=$((passed + total - errors - fails - skipped)); failed=$((failed + errors + fails))
 done
 echo "$passed passed, $failed failed"
