@@ -13,7 +13,7 @@ for dll in tests/*/bin/Debug/net48/*.Tests.dll; do
   echo "$out"
   summary=$(grep -oE "Total: [0-9]+(, Errors: [0-9]+, Failed: [0-9]+, Skipped: [0-9]+)?" <<<"$out" | tail -1)
   [ -n "$summary" ] || { status=1; echo "no summary for $dll"; continue; }
-  read -r total errors fails skipped <<<"$(grep -oE "[0-9]+" <<<"$summary" | tr '\n' ' ') 0 0 0"
+  read -r total errors fails skipped _ <<<"$(grep -oE "[0-9]+" <<<"$summary" | tr '\n' ' ') 0 0 0"
   passed=$((passed + total - errors - fails - skipped)); failed=$((failed + errors + fails))
 done
 echo "$passed passed, $failed failed"
