@@ -1,7 +1,7 @@
 /* Stands in for Windows (user32, kernel32, gdi32, comctl32): exports the Win32 functions the
  * Brarevia code calls and hands each to the managed implementation that Win32Host.Host.Register
- * installs. Built by Win32Host.vbproj with gcc; copied as libuser32.so, libUser32.dll.so,
- * libkernel32.so and libcomctl32.so so that Mono finds it by the names the code imports. */
+ * installs. Built by Win32Host.vbproj with gcc; libuser32.so, libUser32.dll.so, libkernel32.so
+ * and libcomctl32.so depend on it so that Mono finds it by the names the code imports. */
 #include <errno.h>
 #include <stdio.h>
 #include <stdlib.h>
