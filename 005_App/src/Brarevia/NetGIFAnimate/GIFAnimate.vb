@@ -276,7 +276,7 @@ Public Class GIFAnimate
         End Get
         Set(ByVal Value As Boolean)
             Me.FAutoAnimate = Value
-            Me.Animated = True
+            Me.Animated = Value
         End Set
     End Property
 

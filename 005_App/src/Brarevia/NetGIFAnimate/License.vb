@@ -1,0 +1,37 @@
+Namespace Brarevia.NetGIFAnimate
+''' <summary>
+''' The licence check of GIFAnimate (Animated calls it on every set), made once per process. With
+''' no valid key it shows App.Dialogs.AboutBox modally as its nag; the control carries on after OK.
+''' </summary>
+Public NotInheritable Class License
+
+    Private Shared bChecked As Boolean = False
+
+    Private Sub New()
+    End Sub
+
+    ''' <summary>
+    ''' Looks for a key under HKCU. No key format is known to this part, so a key found there is not
+    ''' taken as valid either: both cases show the nag.
+    ''' </summary>
+    Friend Shared Sub Validate()
+
+        If bChecked Then Return
+        bChecked = True
+
+        Dim licenseKey As String = String.Empty
+        Using regKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("SOFTWARE\BRAREVIALTD\NetGIFAnimate", False)
+            If regKey IsNot Nothing Then licenseKey = regKey.GetValue("LICENSE", String.Empty).ToString()
+        End Using
+
+        Using licCheck As New App.Dialogs.AboutBox()
+            licCheck.LabMessage.Text = If(licenseKey.Length = 0,
+                "BrareVia Limited was unable to detect a valid license key on your system. Please contact us via email / web, to obtain a license key for this control.",
+                "The license key found on your system is not valid for this control. Please contact BrareVia Limited via email / web, to obtain a new one.")
+            licCheck.ShowDialog()
+        End Using
+
+    End Sub
+
+End Class
+End Namespace
