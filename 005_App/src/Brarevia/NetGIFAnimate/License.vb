@@ -1,7 +1,8 @@
 Namespace Brarevia.NetGIFAnimate
 ''' <summary>
 ''' The licence check of GIFAnimate (Animated calls it on every set), made once per process. With
-''' no valid key it shows App.Dialogs.AboutBox modally as its nag; the control carries on after OK.
+''' no valid key it shows App.Dialogs.AboutBox modally as its nag (a message short enough for its
+''' one-line label); the control carries on after OK.
 ''' </summary>
 Public NotInheritable Class License
 
@@ -26,8 +27,8 @@ Public NotInheritable Class License
 
         Using licCheck As New App.Dialogs.AboutBox()
             licCheck.LabMessage.Text = If(licenseKey.Length = 0,
-                "BrareVia Limited was unable to detect a valid license key on your system. Please contact us via email / web, to obtain a license key for this control.",
-                "The license key found on your system is not valid for this control. Please contact BrareVia Limited via email / web, to obtain a new one.")
+                "No license key was found for this control.",
+                "The license key found is not valid.")
             licCheck.ShowDialog()
         End Using
 
