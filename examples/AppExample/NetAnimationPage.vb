@@ -11,6 +11,7 @@ Public Class NetAnimationPage
     Private ReadOnly _log As New ListBox With {.Dock = DockStyle.Bottom, .Height = 220, .IntegralHeight = False}
 
     Public Sub New()
+        Win32Host.Host.Register() ' the Win32 stand-in NetAnimation's animate control runs on
         Text = "NetAnimation"
         Dim pick As New Button With {.Text = "Play AVI file...", .Location = New Point(210, 10), .Width = 120}
         Dim [stop] As New Button With {.Text = "Stop", .Location = New Point(210, 45), .Width = 120}
