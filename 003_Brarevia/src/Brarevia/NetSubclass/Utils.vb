@@ -142,7 +142,7 @@ Public Class Utils
 
 #Region "Windows User"
     <DllImport("User32.dll", EntryPoint:="GetClassName", CharSet:=CharSet.Auto, SetLastError:=True)> _
-    Friend Shared Function GetClassName(ByVal hWnd As IntPtr, ByVal lpClassName As String, ByVal nMaxCount As Integer) _
+    Friend Shared Function GetClassName(ByVal hWnd As IntPtr, ByVal lpClassName As System.Text.StringBuilder, ByVal nMaxCount As Integer) _
         As Integer
     End Function
     <DllImport("User32.dll", EntryPoint:="FindWindow", CharSet:=CharSet.Auto, SetLastError:=True)> _
@@ -216,12 +216,12 @@ Public Class Utils
 
     Public Shared Function WindowClassName(ByVal hWnd As IntPtr) As String
         Dim LenClsNme As Integer
-        Dim clsNme As String, MaxLength As Integer = 260
+        Dim clsNme As System.Text.StringBuilder, MaxLength As Integer = 260
         ' The buffer holds 260 characters. The Substring keeps the count GetClassName reports, so
         ' a zero return gives an empty string.
-        clsNme = New String(Chr(0), MaxLength)
+        clsNme = New System.Text.StringBuilder(MaxLength)
         LenClsNme = GetClassName(hWnd, clsNme, MaxLength)
-        Return clsNme.Substring(0, LenClsNme)
+        Return clsNme.ToString().Substring(0, LenClsNme)
     End Function
 
     Public Shared Function WindowFind(ByVal ClassName As String, _
@@ -366,5 +366,13 @@ Public Class Utils
     End Structure
 #End Region
 
+End Class
+
+''' <summary>
+''' The clipboard viewer messages under the names HookClipboard reads; the values are Utils'.
+''' </summary>
+Friend NotInheritable Class Win32
+    Friend Const WM_DRAWCLIPBOARD As Integer = Utils.WmCustom776
+    Friend Const WM_CHANGECBCHAIN As Integer = Utils.WmCustom781
 End Class
 End Namespace
