@@ -235,7 +235,7 @@ Namespace Brarevia.NetSubclass
 		Implements System.IDisposable
 
 #Region "Declarations"
-		Private _handler As ConsoleCtrlEventHandler
+		Private _handler As HandlerRoutine
 		Private _fInstalled As Boolean = False
 #End Region
 
@@ -249,7 +249,7 @@ Namespace Brarevia.NetSubclass
 			Call License.EnsureLicensed()
 			' The delegate is held in a field so the garbage collector cannot reclaim it while
 			' native code still calls it.
-			Me._handler = New ConsoleCtrlEventHandler(AddressOf OnConsoleCtrlEvent)
+			Me._handler = New HandlerRoutine(AddressOf OnConsoleCtrlEvent)
 			' Installed is False when the system refuses the handler.
 			Me._fInstalled = SetConsoleCtrlHandler(Me._handler, True)
 		End Sub 'New
@@ -276,6 +276,8 @@ Namespace Brarevia.NetSubclass
 		''' Console Ctrl Handler Prototype
 		''' </summary>
 		Public Delegate Sub ConsoleCtrlEventHandler(ByVal e As ConsoleCtrlEnum)
+		' The system's HandlerRoutine answers whether it handled the event.
+		Private Delegate Function HandlerRoutine(ByVal e As ConsoleCtrlEnum) As Boolean
 #End Region
 
 
@@ -285,7 +287,7 @@ Namespace Brarevia.NetSubclass
 		End Function 'GetConsoleWindow
 
 		<System.Runtime.InteropServices.DllImport("kernel32.dll")> _
-		Private Shared Function SetConsoleCtrlHandler(ByVal handler As ConsoleCtrlEventHandler, ByVal fAdd As System.Boolean) As System.Boolean
+		Private Shared Function SetConsoleCtrlHandler(ByVal handler As HandlerRoutine, ByVal fAdd As System.Boolean) As System.Boolean
 		End Function 'SetConsoleCtrlHandler
 #End Region
 
@@ -297,11 +299,13 @@ Namespace Brarevia.NetSubclass
 		''' <param name="e">Console control event</param>
 		''' -----------------------------------------------------------------------------
 		<System.Diagnostics.DebuggerStepThrough()> _
-		Private Sub OnConsoleCtrlEvent(ByVal e As ConsoleCtrlEnum)
+		Private Function OnConsoleCtrlEvent(ByVal e As ConsoleCtrlEnum) As Boolean
 			' The system calls this on its own thread, not the UI thread, so handlers must marshal
 			' any UI work.
 			RaiseEvent ConsoleCltrEvent(e)
-		End Sub 'OnConsoleCtrlEvent
+			' Handled, so the default handler does not end the process.
+			Return True
+		End Function 'OnConsoleCtrlEvent
 
 		''' -----------------------------------------------------------------------------
 		''' <summary>
