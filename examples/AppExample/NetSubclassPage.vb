@@ -30,7 +30,6 @@ Public Class NetSubclassPage
         AddHandler keyboard.WHKEYBOARD, Sub(state, e) Report($"WHKEYBOARD {state} {e.KeyCode}")
         console = New HookConsole()
         AddHandler console.ConsoleCltrEvent, Sub(e) Report($"ConsoleCltrEvent {e}")
-        Report($"HookConsole Installed={console.Installed} Handle={console.Handle}")
         Report($"HIWORD(&H50003)={Utils.HIWORD(&H50003)} LOWORD(&H50003)={Utils.LOWORD(&H50003)}")
         AddHandler copy.Click, Sub() Windows.Forms.Clipboard.SetText($"NetSubclass {Date.Now:T}")
         Dim timer As New Timer With {.Interval = 500, .Enabled = True}
@@ -50,7 +49,13 @@ Public Class NetSubclassPage
         AddHandler subclass.MessagePosted, Sub(msg, value) Report($"MessagePosted {msg:X} {value}")
         clipboard = New HookClipboard(Handle)
         AddHandler clipboard.ClipboardChanged, Sub(h) Report($"ClipboardChanged {h}")
+        BeginInvoke(New Action(AddressOf ReportWindows))
+    End Sub
+
+    ''' <summary>The Utils answers, once the form and all its controls are up.</summary>
+    Private Sub ReportWindows()
         Dim form As Form = FindForm()
+        Report($"HookConsole Installed={console.Installed} Handle={console.Handle}")
         For Each child As IntPtr In Utils.WindowEnum(form.Handle)
             Report($"WindowEnum {child} {Control.FromHandle(child)?.GetType().Name} IsChild={Utils.WindowIsChild(form.Handle, child)}")
         Next
@@ -63,7 +68,6 @@ Public Class NetSubclassPage
             log.BeginInvoke(New Action(Of String)(AddressOf Report), line)
         Else
             log.Items.Add(line)
-            log.TopIndex = log.Items.Count - 1
         End If
     End Sub
 
