@@ -61,7 +61,7 @@ Public NotInheritable Class License
         TrialYear = 5
     End Enum
 
-    Friend Shared Sub BlockX()
+    Friend Shared Sub CheckLicence()
         Dim oRegKey As Microsoft.Win32.RegistryKey = Nothing
         Dim frmLicense As NetAnimation.LicenseForm = Nothing
         Dim eLicType As eLicenseTypes = eLicenseTypes.NotRegistered
