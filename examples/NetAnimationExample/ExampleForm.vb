@@ -12,7 +12,7 @@ Public Class ExampleForm
 
     Public Sub New()
         Text = "NetAnimation example"
-        ClientSize = New Size(470, 270)
+        ClientSize = New Size(470, 290)
         _file.Text = IO.Path.GetFullPath(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../../resources/placeholder.avi"))
         ' 0 to 9 are the AnimationType values; 10 is none of them, to see it refused.
         For mode As Integer = 0 To 10

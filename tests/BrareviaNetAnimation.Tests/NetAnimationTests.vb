@@ -107,4 +107,14 @@ Public Class NetAnimationTests
                       End Sub)
     End Sub
 
+    <Fact>
+    Public Sub AutoPlayRebuildsTheWindowThatPlaysItsClip()
+        WithAnimation(Sub(animation)
+                          animation.FileName = Clip
+                          animation.AutoPlay = True
+                          Assert.True(animation.IsOpen)
+                          Assert.True(animation.Playing)
+                      End Sub)
+    End Sub
+
 End Class
