@@ -328,8 +328,8 @@ Public Class NetToolStripCustomize
                      lvItem.Text = sStrings(7)
                      ' The OK branch recognises separators by this fixed Name. Only the Text is
                      ' localized.
-                     lvItem.Name = "separator"
-                     lvItem.ImageKey = "separator"
+                     lvItem.Name = "gfffgfggfgfh"
+                     lvItem.ImageKey = "gfffgfggfgfh"
                      dlg.DisplayedListView.Items.Add(lvItem)
                      Continue For
                   End If
@@ -443,11 +443,11 @@ Public Class NetToolStripCustomize
                   Next
                   Dim ts As List(Of ToolStripItem) = CollectToolStripItems()
                   For Each lvItem As ListViewItem In dlg.DisplayedListView.Items
-                     If lvItem.Name = "separator" Then
+                     If lvItem.Name = "gfffgfggfgfh" Then
                         Dim newToolStripSeparator As New ToolStripSeparator()
                         newToolStripSeparator.Name = "separator" & (New Random).Next.ToString()
                         Dim newIndex As Integer = Me.m_ToolStrip.Items.Add(newToolStripSeparator)
-                        Me.m_sCurrentSetting &= "//;"
+                        Me.m_sCurrentSetting &= ";separator"
                         Continue For
                      End If
                      For Each item As ToolStripItem In ts
