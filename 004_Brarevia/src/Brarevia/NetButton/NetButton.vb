@@ -235,8 +235,11 @@ End Sub
     End Sub 'NotifyDefault
 
     Protected Overrides Sub OnClick(ByVal e As System.EventArgs)
-        ' The base call runs the Click handlers first. CheckLicense runs after them on every click
+        ' The form's DialogResult is set before the Click handlers, as a Button does. The base call
+        ' runs the Click handlers first. CheckLicense runs after them on every click
         ' path that goes through this override, including PerformClick and the keyboard.
+        Dim form As Form = FindForm()
+        If form IsNot Nothing Then form.DialogResult = _dialogResult
         Call MyBase.OnClick(e)
         License.CheckLicense()
     End Sub 'OnClick
@@ -432,7 +435,7 @@ End Sub
         End Using 'Clean-up resources.
 
         'Paint mask light effect if mouse hovering.
-        If State <> ButtonState.Pressed OrElse Me.LightEffect Then
+        If State = ButtonState.Pressed OrElse Me.LightEffect Then
             ' The glow is clipped to the inner rounded outline. ResetClip afterwards stops the
             ' border drawing from being clipped too.
             PaintAppearance(graph)
@@ -708,7 +711,7 @@ End Sub
 #End Region
 
     ''' <summary>
-    ''' Stored only; nothing in this class reads it.
+    ''' OnClick hands it to the form, so as AcceptButton it closes a modal dialog.
     ''' </summary>
     Public Property DialogResult() As DialogResult Implements IButtonControl.DialogResult
         Get
