@@ -1,5 +1,3 @@
-Imports System.Runtime.InteropServices
-
 ''' <summary>
 ''' The Windows functions and messages the animate control is driven with. Strings go to the
 ''' control as UTF-16, so the open message is the Unicode ACM_OPENW and SendMessage is SendMessageW.

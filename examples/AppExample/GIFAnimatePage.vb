@@ -1,5 +1,3 @@
-Imports Brarevia.NetGIFAnimate
-
 ''' <summary>
 ''' 005: a GIFAnimate that loads a GIF file, starts, stops and shows frame N, with its AutoAnimate,
 ''' AutoFit and AutoCenter switches; the list shows its events, its frame count and its errors.

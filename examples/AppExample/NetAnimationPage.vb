@@ -1,5 +1,3 @@
-Imports Brarevia.NetAnimation
-
 ''' <summary>
 ''' 002's NetAnimation: pick an AVI file and play it, stop it, or choose an AnimationMode; the list
 ''' shows Playing and each StateChanged.

@@ -1,5 +1,3 @@
-Imports Brarevia.NetSubclass
-
 ''' <summary>
 ''' NetSubclass (003): a subclassed button, the application's message filter, a keyboard hook,
 ''' the clipboard viewer, the console handler and the window utilities, all reporting to one list.

@@ -1,5 +1,3 @@
-Imports Brarevia.NetGIFAnimate
-
 ''' <summary>
 ''' 005 GIFAnimate and its nag App.Dialogs.AboutBox. The GIFs are written here: 4x4 frames, frame f
 ''' all of colour f (red, green, blue, yellow), 100 ms each (libgdiplus writes no multi-frame GIF).

@@ -1,7 +1,3 @@
-Imports System.ComponentModel
-Imports System.IO
-Imports Brarevia.NetAnimation
-
 Public Class NetAnimationTests
 
     Private Shared ReadOnly Avi As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../../resources/placeholder.avi"))

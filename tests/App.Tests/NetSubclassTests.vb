@@ -1,5 +1,3 @@
-Imports Brarevia.NetSubclass
-
 Public Class NetSubclassTests
     Implements IDisposable
 

@@ -1,5 +1,3 @@
-Imports Brarevia.NetToolStripCustomize
-
 Public Class ToolStripCustomizeTests
 
     ' Each licence nag answered (a set, as a closing form may be seen on two ticks).

@@ -1,5 +1,3 @@
-Imports System.Runtime.InteropServices
-
 Namespace App
 ''' <summary>
 ''' The Win32 calls and constants of App's NetAnimation (user32 SendMessage, gdi32 GetClipBox,
