@@ -1,7 +1,7 @@
 Namespace Brarevia.NetAnimation
 ''' <summary>
-''' NetAnimation's licence check: on first use, with no valid key, App.AboutDialog shows the
-''' notice once.
+''' The licence check of NetAnimation (every play calls it), made once per process. With no valid key it
+''' shows App.AboutDialog modally as its nag; the control carries on after OK.
 ''' </summary>
 Public NotInheritable Class License
 
@@ -10,25 +10,27 @@ Public NotInheritable Class License
     Private Sub New()
     End Sub
 
+    ''' <summary>
+    ''' Looks for a key under HKCU. No key format is known to this part, so a key found there is not
+    ''' taken as valid either: both cases show the nag.
+    ''' </summary>
     Friend Shared Sub CheckLicense()
-        Dim reg_Key As Microsoft.Win32.RegistryKey = Nothing
-        Dim licCheck As App.AboutDialog = Nothing
-        Try
-            If bChecked Then
-                Return
-            End If
 
-            ' No key of this product is known to be valid: whatever the registry holds, the
-            ' notice shows.
-            reg_Key = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("SOFTWARE\BRAREVIALTD\NetAnimation", False)
-            licCheck = New App.AboutDialog()
-            licCheck.LabMessage.Text = "BrareVia Limited was unable to detect a valid license key on your system. Please contact us via email / web, to obtain a license key for this control."
+        If bChecked Then Return
+        bChecked = True
+
+        Dim licenseKey As String = String.Empty
+        Using regKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("SOFTWARE\BRAREVIALTD\NetAnimation", False)
+            If regKey IsNot Nothing Then licenseKey = regKey.GetValue("LICENSE", String.Empty).ToString()
+        End Using
+
+        Using licCheck As New App.AboutDialog()
+            licCheck.LabMessage.Text = If(licenseKey.Length = 0,
+                "BrareVia Limited was unable to detect a valid license key on your system. Please contact us via email / web, to obtain a license key for this control.",
+                "The license key found on your system is not valid for this control. Please contact BrareVia Limited via email / web to obtain a new one.")
             licCheck.ShowDialog()
-            bChecked = True
-        Finally
-            If reg_Key IsNot Nothing Then reg_Key.Close()
-            If licCheck IsNot Nothing Then licCheck.Dispose()
-        End Try
+        End Using
+
     End Sub
 
 End Class

@@ -1,33 +1,35 @@
 Namespace Brarevia.NetToolStripCustomize
+''' <summary>
+''' The licence check of NetToolStripCustomize (ShowDialog calls it), made once per process. With no valid key it
+''' shows About.AboutForm modally as its nag; the control carries on after OK.
+''' </summary>
 Public NotInheritable Class License
 
     Private Shared bChecked As Boolean = False
 
+    Private Sub New()
+    End Sub
+
     ''' <summary>
-    ''' The licence check NetToolStripCustomize.ShowDialog runs: on the first call it reads the key
-    ''' stored under HKCU and shows the About dialog with the licence message. No key checker is
-    ''' part of this assembly, so no stored key passes and the dialog is always shown once.
+    ''' Looks for a key under HKCU. No key format is known to this part, so a key found there is not
+    ''' taken as valid either: both cases show the nag.
     ''' </summary>
     Friend Shared Sub Validate()
 
-        Dim reg_Key As Microsoft.Win32.RegistryKey = Nothing
-        Dim sKey As String = ""
-        Dim licCheck As About.AboutForm = Nothing
-
-        If bChecked Then
-            Return
-        End If
-
-        reg_Key = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("SOFTWARE\BRAREVIALTD\NetToolStripCustomize", False)
-        If Not reg_Key Is Nothing Then
-            sKey = reg_Key.GetValue("LICENSE", "").ToString()
-            reg_Key.Close()
-        End If
-
-        licCheck = New About.AboutForm()
-        licCheck.LabMessage.Text = "BrareVia Limited was unable to detect a valid license key on your system. Please contact us via email / web, to obtain a license key for this control."
-        licCheck.ShowDialog()
+        If bChecked Then Return
         bChecked = True
+
+        Dim licenseKey As String = String.Empty
+        Using regKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("SOFTWARE\BRAREVIALTD\NetToolStripCustomize", False)
+            If regKey IsNot Nothing Then licenseKey = regKey.GetValue("LICENSE", String.Empty).ToString()
+        End Using
+
+        Using licCheck As New About.AboutForm()
+            licCheck.LabMessage.Text = If(licenseKey.Length = 0,
+                "BrareVia Limited was unable to detect a valid license key on your system. Please contact us via email / web, to obtain a license key for this control.",
+                "The license key found on your system is not valid for this control. Please contact BrareVia Limited via email / web to obtain a new one.")
+            licCheck.ShowDialog()
+        End Using
 
     End Sub
 
