@@ -1,7 +1,8 @@
 Namespace Brarevia.NetToolStripCustomize
 ''' <summary>
-''' The licence check of NetToolStripCustomize (ShowDialog calls it), made once per process. With no valid key it
-''' shows About.AboutForm modally as its nag; the control carries on after OK.
+''' The licence check of NetToolStripCustomize (ShowDialog calls it), made once per process. With no valid
+''' key it shows About.AboutForm modally as its nag (a message short enough for its one-line label);
+''' the control carries on after OK.
 ''' </summary>
 Public NotInheritable Class License
 
@@ -26,8 +27,8 @@ Public NotInheritable Class License
 
         Using licCheck As New About.AboutForm()
             licCheck.LabMessage.Text = If(licenseKey.Length = 0,
-                "BrareVia Limited was unable to detect a valid license key on your system. Please contact us via email / web, to obtain a license key for this control.",
-                "The license key found on your system is not valid for this control. Please contact BrareVia Limited via email / web to obtain a new one.")
+                "No license key was found for this control.",
+                "The license key found is not valid.")
             licCheck.ShowDialog()
         End Using
 
