@@ -2,12 +2,9 @@
 ' ResourceStrings.GetString(n). Its encoded strings are not part of these sources and are never
 ' decoded here: every offset answers String.Empty, so the labels and links read from it stay empty.
 Friend NotInheritable Class ResourceStrings
+    Inherits StringTable
 
     Private Sub New()
     End Sub
-
-    Friend Shared Function GetString(ByVal offset As Integer) As String
-        Return String.Empty
-    End Function
 
 End Class
