@@ -6,7 +6,7 @@ Public Class GIFAnimatePage
     Inherits TabPage
 
     Private ReadOnly gif As New GIFAnimate With {.Location = New Point(8, 40), .Size = New Size(160, 160)}
-    Private ReadOnly log As New ListBox With {.Location = New Point(180, 40), .Size = New Size(420, 360)}
+    Private ReadOnly eventList As New ListBox With {.Location = New Point(180, 40), .Size = New Size(420, 360)}
 
     Public Sub New()
         Text = "GIFAnimate"
@@ -22,7 +22,7 @@ Public Class GIFAnimatePage
         AddHandler gif.OnChange, Sub() Log("OnChange, FramesCount = " & gif.FramesCount())
         AddHandler gif.OnStartAnimate, Sub() Log("OnStartAnimate")
         AddHandler gif.OnStopAnimate, Sub() Log("OnStopAnimate")
-        Controls.AddRange({path, frame, gif, log})
+        Controls.AddRange({path, frame, gif, eventList})
     End Sub
 
     Private Sub Add(ByVal button As Button, ByVal click As Action)
@@ -48,8 +48,8 @@ Public Class GIFAnimatePage
     End Sub
 
     Private Sub Log(ByVal line As String)
-        log.Items.Add(line)
-        log.TopIndex = log.Items.Count - 1
+        eventList.Items.Add(line)
+        eventList.TopIndex = eventList.Items.Count - 1
     End Sub
 
 End Class
