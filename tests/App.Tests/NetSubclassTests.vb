@@ -108,6 +108,21 @@ Public Class NetSubclassTests
     End Sub
 
     <Fact>
+    Public Sub TwoClipboardViewersAreBothTold()
+        Using second As New Form With {.Text = "second"}
+            second.Show()
+            Using older As HookClipboard = Make(Function() New HookClipboard(form.Handle)),
+                  newer As HookClipboard = Make(Function() New HookClipboard(second.Handle))
+                AddHandler older.ClipboardChanged, Sub(h) log.Add("older")
+                AddHandler newer.ClipboardChanged, Sub(h) log.Add("newer")
+                Clipboard.SetText(form.Text & " twice")
+                PumpUntil(Function() log.Count > 1)
+                Assert.Equal({"newer", "older"}, log)
+            End Using
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub HookConsoleRaisesConsoleCltrEventOnCtrlC()
         Using hook As HookConsole = Make(Function() New HookConsole())
             AddHandler hook.ConsoleCltrEvent, Sub(e) log.Add(e.ToString())
@@ -151,6 +166,17 @@ Public Class NetSubclassTests
             hook.Enabled = False
             Assert.Equal(0, Win32Host.Host.FireHook(WH_CBT, HookWindows.HCBT_ENUM.HCBT_ACTIVATE, form.Handle, IntPtr.Zero))
             Assert.Equal({"CBT 5"}, log)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TwoHooksOfOneTypeBothGetTheSameLParam()
+        Using older As HookWindows = Make(Function() New HookWindows(HookWindows.HookTypeEnum.WH_CBT)),
+              newer As HookWindows = Make(Function() New HookWindows(HookWindows.HookTypeEnum.WH_CBT))
+            AddHandler older.WHCBT, Sub(code, wParam, lParam, ByRef discard) log.Add($"older {lParam}")
+            AddHandler newer.WHCBT, Sub(code, wParam, lParam, ByRef discard) log.Add($"newer {lParam}")
+            Win32Host.Host.FireHook(WH_CBT, HookWindows.HCBT_ENUM.HCBT_ACTIVATE, form.Handle, New IntPtr(1234))
+            Assert.Equal({"newer 1234", "older 1234"}, log)
         End Using
     End Sub
 

@@ -209,14 +209,16 @@ Namespace Brarevia.NetSubclass
 		Protected Overrides Sub WndProc(ByRef m As System.Windows.Forms.Message)
 			If m.Msg = Win32.WM_DRAWCLIPBOARD Then
 				RaiseEvent ClipboardChanged(m.HWnd)
+				If Me._hwndNext <> IntPtr.Zero Then Utils.SendMessage(Me._hwndNext, m.Msg, m.WParam, m.LParam)
 				MyBase.WndProc(m)
 			ElseIf m.Msg = Win32.WM_CHANGECBCHAIN Then
 				' When the window leaving the chain is the one after us, its successor in LParam
-				' becomes our next viewer; otherwise the message continues to the window's own
-				' procedure.
+				' becomes our next viewer; otherwise the message is sent on to our next viewer and
+				' continues to the window's own procedure.
 				If m.WParam = Me._hwndNext Then
 					Me._hwndNext = m.LParam
 				Else
+					If Me._hwndNext <> IntPtr.Zero Then Utils.SendMessage(Me._hwndNext, m.Msg, m.WParam, m.LParam)
 					MyBase.WndProc(m)
 				End If
 			Else

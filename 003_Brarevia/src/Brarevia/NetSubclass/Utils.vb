@@ -92,6 +92,10 @@ Public Class Utils
     Friend Shared Function PostMessage(ByVal hWnd As IntPtr, ByVal Msg As Integer, ByVal wParam As IntPtr, _
         ByVal lParam As IntPtr) As Boolean
     End Function
+    <DllImport("user32", EntryPoint:="SendMessage", CharSet:=CharSet.Auto, SetLastError:=True)> _
+    Friend Shared Function SendMessage(ByVal hWnd As IntPtr, ByVal Msg As Integer, ByVal wParam As IntPtr, _
+        ByVal lParam As IntPtr) As IntPtr
+    End Function
     ''' <summary>
     ''' Returns zero on failure. SetLastError lets Marshal.GetLastWin32Error report why.
     ''' </summary>
@@ -107,7 +111,7 @@ Public Class Utils
 
     <DllImport("user32", EntryPoint:="CallNextHookEx", CharSet:=CharSet.Auto, SetLastError:=True)> _
     Friend Shared Function CallNextHookEx(ByVal handle As IntPtr, ByVal code As Integer, ByVal wParam As IntPtr, _
-        ByRef lParam As IntPtr) As Integer
+        ByVal lParam As IntPtr) As Integer
     End Function
     <DllImport("user32", EntryPoint:="WindowFromPoint", CharSet:=CharSet.Auto, SetLastError:=True)> _
     Friend Shared Function WindowFromPoint(ByVal p As Point) As IntPtr
