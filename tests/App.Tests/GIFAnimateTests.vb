@@ -70,6 +70,29 @@ Public Class GIFAnimateTests
     End Sub
 
     <Fact>
+    Public Sub ImageRepaintsAtOnceWhenNoAnimationStarts()
+        Using form As New Form(), gif As New GIFAnimate()
+            Run(Sub() gif.AutoAnimate = False)
+            form.Controls.Add(gif)
+            Dim painted As New List(Of Image)
+            AddHandler gif.Paint, Sub() painted.Add(gif.Image)
+            form.Show()
+            ' The first paint comes once the window is mapped.
+            For wait As Integer = 1 To 200
+                If painted.Count > 0 Then Exit For
+                Application.DoEvents() : Threading.Thread.Sleep(10)
+            Next
+            painted.Clear()
+            Dim still As Image = Image.FromFile(WriteGif(1))
+            gif.Image = still
+            gif.Update()
+            gif.Image = Nothing
+            gif.Update()
+            Assert.Equal({still, Nothing}, painted)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ShowFrameStopsAndShowsThatFrame()
         Using gif As New GIFAnimate With {.Size = New Size(40, 40)}
             Run(Sub() gif.LoadFromFile(WriteGif(4)))

@@ -345,6 +345,7 @@ Public Class GIFAnimate
                         Me.Animated = True
                     End If
                 End If
+                Me.Invalidate()
             Catch ex As Exception
                 ErrorOnTry = True
                 Throw New System.Exception(ex.Message, ex)
