@@ -132,9 +132,11 @@ Public Class GIFAnimateTests
             Run(Sub() gif.LoadFromFile(WriteGif(4)))
             Run(Sub() gif.AutoAnimate = False)
             Assert.False(gif.Animated)
+            Dim first As Image = gif.Image
             gif.LoadFromFile(WriteGif(1))
             Assert.False(gif.Animated)
             Assert.NotNull(gif.Image)
+            Assert.Throws(Of ArgumentException)(Function() first.Width)
             Assert.Equal(1, seen.Where(Function(e) e = "Start").Count())
         End Using
     End Sub

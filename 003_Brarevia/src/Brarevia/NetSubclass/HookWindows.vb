@@ -230,7 +230,7 @@ Namespace Brarevia.NetSubclass
                         Dim ksKeyState As KeyStateEnum
                         ' Bit 31 of lParam is set when the key is being released. For example,
                         ' &HC0000001 gives KeyUp and &H00000001 gives KeyDown.
-                        If (lParam.ToInt32() And &H80000000) = &H80000000 Then
+                        If (lParam.ToInt64() And &H80000000L) = &H80000000L Then
                             ksKeyState = KeyStateEnum.KeyUp
                         Else
                             ksKeyState = KeyStateEnum.KeyDown

@@ -244,9 +244,8 @@ Public Class Utils
         Public Size As Integer
         Public ExcludeRect As MenuItemInfo
         Public Function GetSize() As Integer
-            ' Adds 4 bytes for Size to MenuItemInfo's size. For example, with 8-byte pointers that
-            ' is 4 + 28 = 32; with 4-byte pointers it is 28.
-            Return 4 + ExcludeRect.GetSize()
+            ' The marshalled size, padding included: 40 with 8-byte pointers, 28 with 4-byte ones.
+            Return Marshal.SizeOf(Me)
         End Function
     End Structure
 
@@ -259,8 +258,9 @@ Public Class Utils
         Public ItemId As Integer
         Public SubMenu As IntPtr
         Public Function GetSize() As Integer
-            ' Five Integer fields make 20 bytes, plus one pointer.
-            Return 20 + IntPtr.Size
+            ' Five Integer fields make 20 bytes, plus one pointer aligned to its size: 32 with
+            ' 8-byte pointers, 24 with 4-byte ones.
+            Return Marshal.SizeOf(Me)
         End Function
     End Structure
 

@@ -161,6 +161,7 @@ Public Class GIFAnimate
 
                 'Don't animate
                 Me.Animated = False
+                If (Me.FImage IsNot Nothing) Then Me.FImage.Dispose()
 
                 'load from file
                 Me.FImage = Image.FromFile(FileName, True)
@@ -330,7 +331,7 @@ Public Class GIFAnimate
             Try
                 If (Me.FImage IsNot Nothing) Then
                     Me.Animated = False
-                    Me.FImage.Dispose()
+                    If (Me.FImage IsNot value) Then Me.FImage.Dispose()
                     Me.FImage = Nothing
                 End If
 
