@@ -307,7 +307,7 @@ Friend Class ButtonListDialog
     End Sub
 
     Private Sub butReset_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ResetButton.Click
-        Dim result As MsgBoxResult = MsgBox(_resetConfirmText, MsgBoxStyle.YesNo Or MsgBoxStyle.Critical Or MsgBoxStyle.Question, _
+        Dim result As MsgBoxResult = MsgBox(_resetConfirmText, MsgBoxStyle.YesNo Or MsgBoxStyle.Question, _
         Me.Text)
         If result = MsgBoxResult.Yes Then
             'this is used to indicate that the reset button has been clicked

@@ -334,8 +334,8 @@ Public Class NetToolStripCustomize
                      Continue For
                   End If
                   Dim lvDisplayedItem As New ListViewItem
-                  ' Display text fallback order: Text without "&", then ToolTipText, then Tag as a
-                  ' string, then Name.
+                  ' Display text fallback order: Text without "&", then ToolTipText, then Tag if it
+                  ' holds a string, then Name.
                   If item.Text <> "" Then
                      'Bug in item.Text returns "&" if ShortcutKey is Alt+...
                      lvDisplayedItem.Text = item.Text.Replace("&", "")
@@ -343,7 +343,7 @@ Public Class NetToolStripCustomize
                      If item.ToolTipText <> "" Then
                         lvDisplayedItem.Text = item.ToolTipText
                      Else
-                        If Not IsNothing(item.Tag) Then
+                        If TypeOf item.Tag Is String Then
                            If CStr(item.Tag) <> "" Then
                               lvDisplayedItem.Text = CStr(item.Tag)
                            Else
