@@ -599,8 +599,9 @@ Public Class NetSplitButton : Inherits Control : Implements IButtonControl
             End If
         End If
 
-        ' In AlwaysDropDown mode, Space and Enter toggle the drop down menu.
-        If Not toggleMenu AndAlso (kea.KeyCode = Keys.Space OrElse kea.KeyCode = Keys.Return) AndAlso AlwaysDropDown Then
+        ' In AlwaysDropDown mode, Space and Enter toggle the drop down menu, unless
+        ' PreventEnterSpaceKeys is set.
+        If Not toggleMenu AndAlso (kea.KeyCode = Keys.Space OrElse kea.KeyCode = Keys.Return) AndAlso AlwaysDropDown AndAlso Not PreventEnterSpaceKeys Then
             ' This also fires with no menu assigned; ShowSplitMenu then returns without
             ' raising MenuShowing.
             toggleMenu = True
@@ -753,6 +754,7 @@ Public Class NetSplitButton : Inherits Control : Implements IButtonControl
         ' Text is drawn before the split part. Each routine sets and resets its own clip.
         Me.DrawText(pea.Graphics)
         Me.DrawSplitImage(pea.Graphics)
+        MyBase.OnPaint(pea)
 
     End Sub 'OnPaint
 
@@ -786,7 +788,7 @@ Public Class NetSplitButton : Inherits Control : Implements IButtonControl
     ''' <remarks>The method draws the border directly instead of using ButtonRenderer.DrawButton.</remarks>
     Private Sub DrawFlatButton(ByVal graphics As Graphics, ByVal state As VisualStyles.PushButtonState)
 
-        Dim backBrush As New SolidBrush(BackColor)
+        Dim backBrush As SolidBrush
 
 
         Select Case state
@@ -989,10 +991,12 @@ Public Class NetSplitButton : Inherits Control : Implements IButtonControl
             ' apex pointing down. At scale 1.5 it is 9 px wide and 4.5 px tall, centred on
             ' glyphY. Zero collapses it to a point, and a negative factor flips it to point
             ' up.
-            graphics.FillPolygon(New SolidBrush(If(Enabled, ForeColor, SystemColors.ControlDark)), New PointF() { _
-                New PointF(glyphX - 3.0F * SplitGlyphScaling, glyphY - DefaultSplitGlyphScaling * SplitGlyphScaling), _
-                New PointF(glyphX + 3.0F * SplitGlyphScaling, glyphY - DefaultSplitGlyphScaling * SplitGlyphScaling), _
-                New PointF(glyphX, glyphY + DefaultSplitGlyphScaling * SplitGlyphScaling)})
+            Using glyphBrush As New SolidBrush(If(Enabled, ForeColor, SystemColors.ControlDark))
+                graphics.FillPolygon(glyphBrush, New PointF() { _
+                    New PointF(glyphX - 3.0F * SplitGlyphScaling, glyphY - DefaultSplitGlyphScaling * SplitGlyphScaling), _
+                    New PointF(glyphX + 3.0F * SplitGlyphScaling, glyphY - DefaultSplitGlyphScaling * SplitGlyphScaling), _
+                    New PointF(glyphX, glyphY + DefaultSplitGlyphScaling * SplitGlyphScaling)})
+            End Using
 
         End If
 
@@ -1026,7 +1030,9 @@ Public Class NetSplitButton : Inherits Control : Implements IButtonControl
             rect.Width -= 1
             rect.Height -= 1
 
-            graphics.DrawRectangle(New Pen(ForeColor), rect)
+            Using framePen As New Pen(ForeColor)
+                graphics.DrawRectangle(framePen, rect)
+            End Using
         End If
 
         ' Fills background.
@@ -1035,7 +1041,9 @@ Public Class NetSplitButton : Inherits Control : Implements IButtonControl
 
             ' The 4 px inset keeps the themed border visible while BackColor covers the face.
             fillRect.Inflate(-4, -4)
-            graphics.FillRectangle(New SolidBrush(BackColor), fillRect)
+            Using fillBrush As New SolidBrush(BackColor)
+                graphics.FillRectangle(fillBrush, fillRect)
+            End Using
         End If
 
     End Sub 'DrawDefaultButton
@@ -1170,7 +1178,7 @@ Public Class NetSplitButton : Inherits Control : Implements IButtonControl
         ' Renders text.
         If UseCompatibleTextRendering Then
 
-            graphics.DrawString(Text, Font, New SolidBrush(ForeColor), rcb, stringFormat)
+            graphics.DrawString(Text, Font, whiteBrush, rcb, stringFormat)
         Else
             If Enabled Then
                 TextRenderer.DrawText(graphics, Text, Font, rcb, ForeColor, textFormatFlags)
@@ -1191,6 +1199,7 @@ Public Class NetSplitButton : Inherits Control : Implements IButtonControl
 
         whiteBrush.Dispose()
         grayBrush.Dispose()
+        stringFormat.Dispose()
         graphics.ResetClip()
 
     End Sub 'DrawText
@@ -1232,6 +1241,8 @@ Public Class NetSplitButton : Inherits Control : Implements IButtonControl
             textSize = TextRenderer.MeasureText(Text, Font, New Drawing.Size(Integer.MaxValue, Integer.MaxValue), textFormatFlags)
             textSize.Width += 2
         End If
+        graphics.Dispose()
+        stringFormat.Dispose()
 
         ' Text and image share the same area, so each dimension is the larger of the two.
         If image Is Nothing Then

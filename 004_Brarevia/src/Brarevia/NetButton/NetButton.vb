@@ -428,9 +428,13 @@ End Sub
             rect = New Rectangle(8, 8, Me.Width - 17, Me.Height - 17)
             'Monitor Enabled to draw control.
             If Me.Enabled Then
-                Call graph.DrawString(TextButton, Font, New SolidBrush(ColorText), rect, format)
+                Using textBrush As SolidBrush = New SolidBrush(ColorText)
+                    Call graph.DrawString(TextButton, Font, textBrush, rect, format)
+                End Using
             Else
-                Call graph.DrawString(TextButton, Font, New SolidBrush(ColorDisabled), rect, format)
+                Using textBrush As SolidBrush = New SolidBrush(ColorDisabled)
+                    Call graph.DrawString(TextButton, Font, textBrush, rect, format)
+                End Using
             End If
         End Using 'Clean-up resources.
 
@@ -487,6 +491,7 @@ End Sub
         Using path As GraphicsPath = Me.GetPath(rect, Me.CornerRadius, Me.CornerRadius, Me.CornerRadius, Me.CornerRadius), borderPen As Pen = New Pen(col)
             graph.DrawPath(borderPen, path)
         End Using 'Clean-up resources.
+        MyBase.OnPaint(e)
 
     End Sub 'OnPaint
 
@@ -729,7 +734,9 @@ End Sub
         End Get
         Set(ByVal Value As Image)
             ' The previous image is disposed and a clone of the new one is kept, so the caller
-            ' keeps ownership of the image it passed in. Setting Nothing clears the image.
+            ' keeps ownership of the image it passed in. Setting Nothing clears the image, and
+            ' assigning the current image back keeps it.
+            If Value Is _image Then Exit Property
             If (Not (_image Is Nothing)) Then
                 Me._image.Dispose() 'Clean-up current resource
                 Me._image = Nothing 'Set to nothing the current resource
@@ -783,7 +790,7 @@ End Sub
         End Get
     End Property 'State
 
-    <DefaultValue("NetButton"), Category("NetButton"), Description("Gets/Sets the text that is displayed on the button.")> _
+    <DefaultValue("TextButton"), Category("NetButton"), Description("Gets/Sets the text that is displayed on the button.")> _
     Public Property TextButton() As String
         Get
             Return _textButton

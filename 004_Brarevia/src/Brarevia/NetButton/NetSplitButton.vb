@@ -364,12 +364,12 @@ Namespace Brarevia.NetButton
 
 			' Toggles the menu when a menu is attached and either Ctrl+Space is released, Ctrl is
 			' released while a Space press is pending, or (with any menu) Space or Enter is
-			' released with AlwaysDropDown set. Every other Space release after a focused Space
-			' press becomes a normal click.
+			' released with AlwaysDropDown set and PreventEnterSpaceKeys off. Every other Space
+			' release after a focused Space press becomes a normal click.
 			If (Me.myContextMenu IsNot Nothing AndAlso _
 				((kea.Modifiers = Keys.Control AndAlso (kea.KeyCode = Keys.Space Or Me.myShowPopup)) _
 				OrElse (kea.KeyCode = Keys.ControlKey AndAlso Me.myShowPopup))) _
-				OrElse ((kea.KeyCode = Keys.Space OrElse kea.KeyCode = Keys.Enter) AndAlso Me.AlwaysDropDown) Then
+				OrElse ((kea.KeyCode = Keys.Space OrElse kea.KeyCode = Keys.Enter) AndAlso Me.AlwaysDropDown AndAlso Not Me.PreventEnterSpaceKeys) Then
 				Me.myShowPopup = False
 				If Me.myContextMenu Is Nothing OrElse Not Me.myContextMenu.Visible Then
 					Me.ShowDropDownMenu()
@@ -474,6 +474,7 @@ Namespace Brarevia.NetButton
 			End If
 			DrawText(pea.Graphics)
 			DrawDropDown(pea.Graphics)
+			MyBase.OnPaint(pea)
 		End Sub
 
 		Protected Overridable Sub OnSplitButtonClick(ByVal eventArgs As EventArgs)
@@ -485,7 +486,7 @@ Namespace Brarevia.NetButton
 		End Sub
 
 		Private Sub DrawFlatBackground(ByVal g As Graphics, ByVal rbs As System.Windows.Forms.VisualStyles.PushButtonState)
-			Dim backBrush As New SolidBrush(BackColor)
+			Dim backBrush As SolidBrush
 			Select Case rbs
 				Case Windows.Forms.VisualStyles.PushButtonState.Normal
 					backBrush = New SolidBrush(BackColor)
@@ -627,11 +628,13 @@ Namespace Brarevia.NetButton
 					Dim yCenter As Single = rect.Y + rect.Height / 2.0F
 
 					' DrawDropDown runs last in OnPaint, so these Graphics settings affect nothing
-					' else drawn in this paint.
+					' else the control draws in this paint.
 					g.CompositingQuality = CompositingQuality.Default
 					g.SmoothingMode = SmoothingMode.None
 
-					g.FillPolygon(New SolidBrush(If(Me.Enabled, ForeColor, SystemColors.ControlDark)), New PointF() {New PointF(xCenter - (3 * SplitGlyphScaling), yCenter - (1.5F * SplitGlyphScaling)), New PointF(xCenter + (3 * SplitGlyphScaling), yCenter - (1.5F * SplitGlyphScaling)), New PointF(xCenter, yCenter + (1.5F * SplitGlyphScaling))})
+					Using glyphBrush As New SolidBrush(If(Me.Enabled, ForeColor, SystemColors.ControlDark))
+						g.FillPolygon(glyphBrush, New PointF() {New PointF(xCenter - (3 * SplitGlyphScaling), yCenter - (1.5F * SplitGlyphScaling)), New PointF(xCenter + (3 * SplitGlyphScaling), yCenter - (1.5F * SplitGlyphScaling)), New PointF(xCenter, yCenter + (1.5F * SplitGlyphScaling))})
+					End Using
 				End If
 
 
@@ -656,7 +659,9 @@ Namespace Brarevia.NetButton
 				buttonRect = ClientRectangle
 				buttonRect.Width -= 1
 				buttonRect.Height -= 1
-				g.DrawRectangle(New Pen(ForeColor), buttonRect)
+				Using framePen As New Pen(ForeColor)
+					g.DrawRectangle(framePen, buttonRect)
+				End Using
 			End If
 
 			If Not UseVisualStyleBackColor Then
@@ -665,7 +670,9 @@ Namespace Brarevia.NetButton
 				' The custom BackColor stops 4 pixels from the edge so the rendered button chrome
 				' stays visible.
 				r.Inflate(-4, -4)
-				g.FillRectangle(New SolidBrush(BackColor), r)
+				Using fillBrush As New SolidBrush(BackColor)
+					g.FillRectangle(fillBrush, r)
+				End Using
 			End If
 		End Sub
 
@@ -759,7 +766,7 @@ Namespace Brarevia.NetButton
 				textBounds.Y = contentLocation.Bottom - textBounds.Height
 			End If
 			If Me.UseCompatibleTextRendering Then
-				g.DrawString(Text, Font, New SolidBrush(ForeColor), textBounds, sf)
+				g.DrawString(Text, Font, brushLabel, textBounds, sf)
 			Else
 				If Me.Enabled Then
 					TextRenderer.DrawText(g, Text, Font, textBounds, ForeColor, tff)
@@ -778,6 +785,7 @@ Namespace Brarevia.NetButton
 			End If
 			brushLabel.Dispose()
 			shadowBrush.Dispose()
+			sf.Dispose()
 			g.ResetClip()
 		End Sub
 
@@ -829,6 +837,8 @@ Namespace Brarevia.NetButton
 					extent = TextRenderer.MeasureText(Text, Font, New Size(Integer.MaxValue, Integer.MaxValue), tff)
 					extent.Width += 2
 				End If
+				g.Dispose()
+				sf.Dispose()
 
 				If buttonImage IsNot Nothing Then
 					textSize.Width = Math.Max(extent.Width, buttonImage.Width)
