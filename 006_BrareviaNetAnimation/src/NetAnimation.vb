@@ -357,8 +357,8 @@ Partial Public Class NetAnimation
     ''' <remarks></remarks>
     Private Function GetDefaultAnimation() As String
         Dim FileNamePath As String = ""
+        Dim filepath As String = ""
         Try
-            Dim filepath As String = ""
             ' Built-in clips are written to the user's temporary folder under fixed names.
             Dim tempdir As String = My.Computer.FileSystem.SpecialDirectories.Temp
             ' Adds the separator so the concatenation forms a path, for example C:\Temp plus
@@ -370,7 +370,7 @@ Partial Public Class NetAnimation
                 Case AnimationType.EmptyRecycleBin
                     filepath = tempdir & "EmpryRecycleBin.avi"
                     ' Every open deletes and rewrites the file from resources, so each open reads
-                    ' a fresh copy of the embedded bytes.
+                    ' a fresh copy of the embedded bytes, unless another control holds it open.
                     If File.Exists(filepath) Then File.Delete(filepath)
                     File.WriteAllBytes(filepath, My.Resources.EmpryRecycleBin)
 
@@ -423,7 +423,8 @@ Partial Public Class NetAnimation
             End Select
             FileNamePath = filepath
         Catch
-            FileNamePath = ""
+            ' A copy that another control holds open cannot be replaced, so it is used as it is.
+            FileNamePath = If(File.Exists(filepath), filepath, "")
 
         End Try
         Return FileNamePath
@@ -523,7 +524,7 @@ Partial Public Class NetAnimation
         If m.Msg = &H84 Then
             Dim lParam As IntPtr = m.LParam
             Dim lp As Int32 = lParam.ToInt32()
-            Dim x As Integer = lp And &HFFFF
+            Dim x As Integer = (lp << 16) >> 16 ' sign-extended, as x is negative left of the primary monitor
             Dim y As Integer = lp >> 16
             Dim pos As Point = PointToClient(New Point(x, y))
             If ClientRectangle.Contains(pos) Then
@@ -544,7 +545,7 @@ Partial Public Class NetAnimation
                 hgraph = Graphics.FromHdc(m.WParam)
                 Dim rc As New NativeMethods.RECT
                 Dim ok As Boolean = NativeMethods.GetWindowRect(New Runtime.InteropServices.HandleRef(Me, Me.Handle), rc)
-                eventargs = New PaintEventArgs(hgraph, rc.ToRectangle())
+                eventargs = New PaintEventArgs(hgraph, Me.RectangleToClient(rc.ToRectangle()))
                 OnPaintBackground(eventargs)
                 ' A nonzero result is returned and the base handler is not called, so the default
                 ' painting is suppressed.

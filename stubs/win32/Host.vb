@@ -160,23 +160,18 @@ Public NotInheritable Class Host
         Return 1
     End Function
 
-    ''' <summary>The clip box of a window's device context is its client area; NetAnimation passes
-    ''' the window handle. A GDI+ device context gives its visible clip bounds. Answers
-    ''' SIMPLEREGION (2), NULLREGION (1) or ERROR (0).</summary>
+    ''' <summary>A GDI+ device context gives its visible clip bounds; a window handle is no device
+    ''' context. Answers SIMPLEREGION (2), NULLREGION (1) or ERROR (0).</summary>
     Private Shared Function GetClipBox(ByVal hdc As IntPtr, ByVal rect As IntPtr) As Integer
         Dim r As Rectangle
-        Dim c As Control = Control.FromHandle(hdc)
-        If c IsNot Nothing Then
-            r = c.ClientRectangle
-        Else
-            Try
-                Using g As Graphics = Graphics.FromHdc(hdc)
-                    r = Rectangle.Round(g.VisibleClipBounds)
-                End Using
-            Catch ex As Exception
-                Return 0
-            End Try
-        End If
+        If Control.FromHandle(hdc) IsNot Nothing Then Return 0
+        Try
+            Using g As Graphics = Graphics.FromHdc(hdc)
+                r = Rectangle.Round(g.VisibleClipBounds)
+            End Using
+        Catch ex As Exception
+            Return 0
+        End Try
         WriteRect(rect, r)
         Return If(r.Width > 0 AndAlso r.Height > 0, 2, 1)
     End Function

@@ -35,8 +35,7 @@ Namespace Brarevia.NetAnimation
     ''' </summary>
     Private Const DEF_REPET As Integer = -1
     ''' <summary>
-    ''' Used both as the 16-bit mask for hit-test coordinates and as the upper cap for frame
-    ''' numbers.
+    ''' The upper cap for frame numbers, which ACM_PLAY takes in 16 bits.
     ''' </summary>
     Private Const MAXLONG As Integer = 65535
     Private Const DEF_START_FRAME As Integer = 0
@@ -197,7 +196,7 @@ Namespace Brarevia.NetAnimation
             ' Reports the border if not on the client area
             Dim lParam As IntPtr = m.LParam
             Dim lp As Integer = lParam.ToInt32()
-            Dim xPos As Integer = (lp And MAXLONG)
+            Dim xPos As Integer = (lp << 16) >> 16 ' sign-extended, as x is negative left of the primary monitor
             ' The lParam of WM_NCHITTEST packs screen coordinates, x in the low word and y in the
             ' high word. For example, 0x00C80064 gives x = 100 and y = 200. The point is turned
             ' into client coordinates before the test.
@@ -219,7 +218,7 @@ Namespace Brarevia.NetAnimation
                 Dim rc As App.NativeMethods.RECT = Nothing
                 ' The clip box limits the paint arguments to the region Windows actually wants
                 ' erased.
-                Dim dummy As Boolean = App.NativeMethods.GetClipBox(New HandleRef(Me, Handle), rc)
+                Dim dummy As Boolean = App.NativeMethods.GetClipBox(New HandleRef(Me, m.WParam), rc)
 
                 e = New PaintEventArgs(dc, rc.ToRectangle()) ' Get the paint event arguments
                 OnPaintBackground(e)
@@ -332,12 +331,13 @@ Namespace Brarevia.NetAnimation
 
     ''' <summary>
     ''' Each built-in animation is written from the resources into the temp folder on every open,
-    ''' and any existing copy is deleted first. Any I/O failure returns an empty string, so the open
+    ''' and any existing copy is deleted first. A copy that cannot be replaced, as another control
+    ''' holds it open, is used as it is; any other I/O failure returns an empty string, so the open
     ''' fails quietly.
     ''' </summary>
     Private Function GetAnimaionFileName() As String
+        Dim res As String = ""
         Try
-            Dim res As String = ""
             Dim s As String = My.Computer.FileSystem.SpecialDirectories.Temp
             ' The folder path is concatenated with the file name directly, so it needs a trailing
             ' separator.
@@ -386,7 +386,7 @@ Namespace Brarevia.NetAnimation
             End Select
             Return res
         Catch
-            Return ""
+            Return If(System.IO.File.Exists(res), res, "")
         End Try
     End Function
 
