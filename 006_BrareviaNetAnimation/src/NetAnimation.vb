@@ -523,7 +523,7 @@ Partial Public Class NetAnimation
         ' before the bounds test.
         If m.Msg = &H84 Then
             Dim lParam As IntPtr = m.LParam
-            Dim lp As Int32 = lParam.ToInt32()
+            Dim lp As Int32 = CInt((lParam.ToInt64() << 32) >> 32) ' the low 32 bits: a 64-bit lParam holds them unsigned
             Dim x As Integer = (lp << 16) >> 16 ' sign-extended, as x is negative left of the primary monitor
             Dim y As Integer = lp >> 16
             Dim pos As Point = PointToClient(New Point(x, y))

@@ -195,7 +195,7 @@ Namespace Brarevia.NetAnimation
         If m.Msg = 132 Then ' WM_NCHITTEST
             ' Reports the border if not on the client area
             Dim lParam As IntPtr = m.LParam
-            Dim lp As Integer = lParam.ToInt32()
+            Dim lp As Integer = CInt((lParam.ToInt64() << 32) >> 32) ' the low 32 bits: a 64-bit lParam holds them unsigned
             Dim xPos As Integer = (lp << 16) >> 16 ' sign-extended, as x is negative left of the primary monitor
             ' The lParam of WM_NCHITTEST packs screen coordinates, x in the low word and y in the
             ' high word. For example, 0x00C80064 gives x = 100 and y = 200. The point is turned
