@@ -122,6 +122,37 @@ Public Class NetSubclassTests
         End Using
     End Sub
 
+    ''' <summary>Counts the WM_DRAWCLIPBOARD messages a window gets.</summary>
+    Private Class DrawClipboardCounter
+        Inherits NativeWindow
+        Public Count As Integer
+        Protected Overrides Sub WndProc(ByRef m As Message)
+            If m.Msg = &H308 Then Count += 1
+            MyBase.WndProc(m)
+        End Sub
+    End Class
+
+    <Fact>
+    Public Sub AViewerThatLeavesTheChainIsToldNoMore()
+        Using second As New Form With {.Text = "second"}, third As New Form With {.Text = "third"}
+            second.Show()
+            third.Show()
+            Dim oldest As HookClipboard = Make(Function() New HookClipboard(form.Handle))
+            Using middle As HookClipboard = Make(Function() New HookClipboard(second.Handle)),
+                  newest As HookClipboard = Make(Function() New HookClipboard(third.Handle))
+                AddHandler middle.ClipboardChanged, Sub(h) log.Add("middle")
+                oldest.Dispose()
+                Dim counter As New DrawClipboardCounter()
+                counter.AssignHandle(form.Handle)
+                Clipboard.SetText(form.Text & " left")
+                PumpUntil(Function() log.Count > 0)
+                counter.ReleaseHandle()
+                Assert.Equal({"middle"}, log)
+                Assert.Equal(0, counter.Count)
+            End Using
+        End Using
+    End Sub
+
     <Fact>
     Public Sub HookConsoleRaisesConsoleCltrEventOnCtrlC()
         Using hook As HookConsole = Make(Function() New HookConsole())
