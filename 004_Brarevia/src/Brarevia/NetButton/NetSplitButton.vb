@@ -35,7 +35,7 @@ Namespace Brarevia.NetButton
 		''' <summary>
 		''' Indicates whether the SplitButton always show the drop down arrow.
 		''' </summary>
-		Private myAllwaysDropDown As Boolean = False
+		Private myAlwaysDropDown As Boolean = False
 		Private myContextMenu As ContextMenuStrip
 		''' <summary>
 		''' The same delegate instance is added and removed in the ContextMenuStrip setter, so
@@ -928,11 +928,11 @@ Namespace Brarevia.NetButton
 		<Browsable(True), DefaultValue(False), Description("Indicates whether the SplitButton always shows the drop-down menu even if the non-split part is clicked."), Category("Behavior"), DesignerSerializationVisibility(DesignerSerializationVisibility.Visible)> _
 		Public Property AlwaysDropDown() As Boolean
 			Get
-				Return Me.myAllwaysDropDown
+				Return Me.myAlwaysDropDown
 			End Get
 			Set(ByVal value As Boolean)
-				If Me.myAllwaysDropDown <> value Then
-					Me.myAllwaysDropDown = value
+				If Me.myAlwaysDropDown <> value Then
+					Me.myAlwaysDropDown = value
 					UpdatePartState()
 					Invalidate()
 					Update()
