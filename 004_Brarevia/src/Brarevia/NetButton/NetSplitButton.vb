@@ -900,7 +900,7 @@ Namespace Brarevia.NetButton
 			If Me.Enabled Then
 				If Me.myContextMenu IsNot Nothing AndAlso Me.myContextMenu.Visible AndAlso current Is Me Then
 					Me.CurrentPartState = PartState.PressedSplit
-				ElseIf WhereMouseIs OrElse myShowPopup Then
+				ElseIf MouseIsMain OrElse myShowPopup Then
 					Me.CurrentPartState = If(System.Windows.Forms.Control.MouseButtons = System.Windows.Forms.MouseButtons.Left OrElse Me.myShowPopup, PartState.Pressed, PartState.Hot)
 				ElseIf MouseIsDropDown Then
 					Me.CurrentPartState = If(System.Windows.Forms.Control.MouseButtons = System.Windows.Forms.MouseButtons.Left, PartState.PressedSplit, PartState.HotSplit)
@@ -1458,7 +1458,7 @@ Namespace Brarevia.NetButton
 #Region "Private properties"
 
 		''' <summary>Indicates whether the mouse is over the display part of the splitbutton.</summary>
-		Private ReadOnly Property WhereMouseIs() As Boolean
+		Private ReadOnly Property MouseIsMain() As Boolean
 			Get
 				Dim mainRect As Rectangle = ClientRectangleMain
 				' MousePosition is in screen coordinates and is converted to client coordinates
