@@ -57,9 +57,9 @@ Namespace Brarevia.NetButton
 		''' </summary>
 		Private myUseCompatibleTextRendering As Boolean = False
 		''' <summary>
-		''' Indicates whether dropdown menu is visible.
+		''' Indicates whether a Space press on the focused button awaits its key up.
 		''' </summary>
-		Private myShowPopup As Boolean
+		Private mySpacePending As Boolean
 		''' <summary>
 		''' Gets or sets a value that is returned to the parent form when the button is clicked.
 		''' </summary>
@@ -351,7 +351,7 @@ Namespace Brarevia.NetButton
 		Protected Overrides Sub OnKeyDown(ByVal kea As KeyEventArgs)
 			If kea.KeyCode = Keys.Space Then
 				If Me.Focused Then
-					Me.myShowPopup = True
+					Me.mySpacePending = True
 				End If
 				Me.UpdatePartState()
 				kea.Handled = True
@@ -367,10 +367,10 @@ Namespace Brarevia.NetButton
 			' released with AlwaysDropDown set and PreventEnterSpaceKeys off. Every other Space
 			' release after a focused Space press becomes a normal click.
 			If (Me.myContextMenu IsNot Nothing AndAlso _
-				((kea.Modifiers = Keys.Control AndAlso (kea.KeyCode = Keys.Space Or Me.myShowPopup)) _
-				OrElse (kea.KeyCode = Keys.ControlKey AndAlso Me.myShowPopup))) _
+				((kea.Modifiers = Keys.Control AndAlso (kea.KeyCode = Keys.Space Or Me.mySpacePending)) _
+				OrElse (kea.KeyCode = Keys.ControlKey AndAlso Me.mySpacePending))) _
 				OrElse ((kea.KeyCode = Keys.Space OrElse kea.KeyCode = Keys.Enter) AndAlso Me.AlwaysDropDown AndAlso Not Me.PreventEnterSpaceKeys) Then
-				Me.myShowPopup = False
+				Me.mySpacePending = False
 				If Me.myContextMenu Is Nothing OrElse Not Me.myContextMenu.Visible Then
 					Me.ShowDropDownMenu()
 				Else
@@ -378,9 +378,9 @@ Namespace Brarevia.NetButton
 					current = Nothing
 				End If
 			Else
-				If Me.myShowPopup Then
+				If Me.mySpacePending Then
 					If kea.KeyCode = Keys.Space Then
-						Me.myShowPopup = False
+						Me.mySpacePending = False
 						Me.OnClick(EventArgs.Empty)
 					End If
 				End If
@@ -900,8 +900,8 @@ Namespace Brarevia.NetButton
 			If Me.Enabled Then
 				If Me.myContextMenu IsNot Nothing AndAlso Me.myContextMenu.Visible AndAlso current Is Me Then
 					Me.CurrentPartState = PartState.PressedSplit
-				ElseIf MouseIsMain OrElse myShowPopup Then
-					Me.CurrentPartState = If(System.Windows.Forms.Control.MouseButtons = System.Windows.Forms.MouseButtons.Left OrElse Me.myShowPopup, PartState.Pressed, PartState.Hot)
+				ElseIf MouseIsMain OrElse mySpacePending Then
+					Me.CurrentPartState = If(System.Windows.Forms.Control.MouseButtons = System.Windows.Forms.MouseButtons.Left OrElse Me.mySpacePending, PartState.Pressed, PartState.Hot)
 				ElseIf MouseIsDropDown Then
 					Me.CurrentPartState = If(System.Windows.Forms.Control.MouseButtons = System.Windows.Forms.MouseButtons.Left, PartState.PressedSplit, PartState.HotSplit)
 				Else
