@@ -156,7 +156,7 @@ Namespace Brarevia.NetButton
 #Region "Private Methods"
 
 		''' <summary>
-		''' This is used for the TextRenderer path; GetStringFormatFlags builds the matching
+		''' This is used for the TextRenderer path; GetStringFormat builds the matching
 		''' StringFormat for compatible rendering. Keep both in step so measuring and drawing agree.
 		''' NoPrefix shows '&amp;' literally, while HidePrefix still treats it as a prefix but hides
 		''' the underline.
@@ -182,7 +182,7 @@ Namespace Brarevia.NetButton
 		''' <summary>
 		''' Returns a new StringFormat on every call.
 		''' </summary>
-		Private Function GetStringFormatFlags() As StringFormat
+		Private Function GetStringFormat() As StringFormat
 			Dim result As New StringFormat()
 			If (Me.RightToLeft = System.Windows.Forms.RightToLeft.Yes) Then
 				result.FormatFlags = (result.FormatFlags Or StringFormatFlags.DirectionRightToLeft)
@@ -712,7 +712,7 @@ Namespace Brarevia.NetButton
 			contentLocation.Width -= Padding.Left + Padding.Right + 2
 			contentLocation.Height -= Padding.Top + Padding.Bottom
 			Dim tff As TextFormatFlags = GetTextFormatFlags()
-			Dim sf As StringFormat = GetStringFormatFlags()
+			Dim sf As StringFormat = GetStringFormat()
 			Dim textBounds As Rectangle
 			If UseCompatibleTextRendering Then
 				' GDI+ measuring is limited to the available width, then widened by two pixels in
@@ -828,7 +828,7 @@ Namespace Brarevia.NetButton
 				Dim g As Graphics = CreateGraphics()
 				Dim buttonImage As Image = GetImage()
 				Dim tff As TextFormatFlags = GetTextFormatFlags()
-				Dim sf As StringFormat = GetStringFormatFlags()
+				Dim sf As StringFormat = GetStringFormat()
 				Dim extent As Size
 				If UseCompatibleTextRendering Then
 					extent = g.MeasureString(Text, Font, Integer.MaxValue, sf).ToSize()
