@@ -705,7 +705,6 @@ Namespace Brarevia.NetButton
 			g.SetClip(rect)
 
 			Dim brushLabel As New SolidBrush(ForeColor)
-			Dim shadowBrush As New SolidBrush(SystemColors.ControlDark)
 			Dim contentLocation As Rectangle = contentRect
 			contentLocation.X += Padding.Left
 			contentLocation.Y += Padding.Top
@@ -784,7 +783,6 @@ Namespace Brarevia.NetButton
 				End If
 			End If
 			brushLabel.Dispose()
-			shadowBrush.Dispose()
 			sf.Dispose()
 			g.ResetClip()
 		End Sub
