@@ -1147,12 +1147,12 @@ Namespace Brarevia.NetButton
 				' The split part is the rightmost SplitSize pixels, plus the border in Flat style.
 				' For example, at width 130 with SplitSize 24 it is x=106, width 24; Flat with
 				' BorderSize 2 gives x=104, width 26.
-				Dim dropDownSize As Integer = ClientSize.Width
-				dropDownSize -= Math.Max(SplitSize, 0)
+				Dim dropDownLeft As Integer = ClientSize.Width
+				dropDownLeft -= Math.Max(SplitSize, 0)
 				If FlatStyle = FlatStyle.Flat Then
-					dropDownSize -= FlatAppearance.BorderSize
+					dropDownLeft -= FlatAppearance.BorderSize
 				End If
-				Return New Rectangle(ClientRectangle.X + Math.Max(dropDownSize, 0), ClientRectangle.Y, ClientSize.Width - dropDownSize, ClientSize.Height)
+				Return New Rectangle(ClientRectangle.X + Math.Max(dropDownLeft, 0), ClientRectangle.Y, ClientSize.Width - dropDownLeft, ClientSize.Height)
 			End Get
 		End Property
 
