@@ -119,26 +119,26 @@ End Sub
     ''' </summary>
     Private Function GetPath(ByVal rect As RectangleF, ByVal Radius As Single, ByVal upRight As Single, ByVal downRight As Single, ByVal downLeft As Single) As GraphicsPath
         'Provide rounded edges to rectangle.
-        Dim Top As Single = rect.X
-        Dim Left As Single = rect.Y
+        Dim x As Single = rect.X
+        Dim y As Single = rect.Y
         Dim Width As Single = rect.Width
         Dim Height As Single = rect.Height
 
         Dim path As GraphicsPath = New GraphicsPath()
 
         ' Each corner is a Bezier whose control point is the rectangle corner itself.
-        path.AddBezier(Top, Left + Radius, Top, Left, Top + Radius, Left, Top + Radius, Left)
+        path.AddBezier(x, y + Radius, x, y, x + Radius, y, x + Radius, y)
 
-        path.AddLine(Top + Radius, Left, Top + Width - upRight, Left)
-        path.AddBezier(Top + Width - upRight, Left, Top + Width, Left, Top + Width, Left + upRight, Top + Width, Left + upRight)
+        path.AddLine(x + Radius, y, x + Width - upRight, y)
+        path.AddBezier(x + Width - upRight, y, x + Width, y, x + Width, y + upRight, x + Width, y + upRight)
 
-        path.AddLine(Top + Width, Left + upRight, Top + Width, Left + Height - downRight)
-        path.AddBezier(Top + Width, Left + Height - downRight, Top + Width, Left + Height, Top + Width - downRight, Left + Height, Top + Width - downRight, Left + Height)
+        path.AddLine(x + Width, y + upRight, x + Width, y + Height - downRight)
+        path.AddBezier(x + Width, y + Height - downRight, x + Width, y + Height, x + Width - downRight, y + Height, x + Width - downRight, y + Height)
 
-        path.AddLine(Top + Width - downRight, Left + Height, Top + downLeft, Left + Height)
-        path.AddBezier(Top + downLeft, Left + Height, Top, Left + Height, Top, Left + Height - downLeft, Top, Left + Height - downLeft)
+        path.AddLine(x + Width - downRight, y + Height, x + downLeft, y + Height)
+        path.AddBezier(x + downLeft, y + Height, x, y + Height, x, y + Height - downLeft, x, y + Height - downLeft)
 
-        path.AddLine(Top, Left + Height - downLeft, Top, Left + Radius)
+        path.AddLine(x, y + Height - downLeft, x, y + Radius)
 
         Return path
     End Function 'GetPath
