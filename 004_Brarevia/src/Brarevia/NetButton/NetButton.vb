@@ -80,13 +80,13 @@ End Sub
     ''' A control with no parent yet is treated as selectable, because CanFocus needs a window
     ''' chain.
     ''' </summary>
-    Private Function CanSelect() As Boolean
+    Private Function IsSelectable() As Boolean
         If (Not Enabled OrElse Not Visible) Then Return False
         If (Not (Me.Parent Is Nothing)) Then Return Me.CanFocus Else Return True
-    End Function 'CanSelect
+    End Function 'IsSelectable
 
     Protected Overrides Function ProcessMnemonic(ByVal charCode As Char) As Boolean
-        If (Me.UseMnemonic AndAlso Me.CanSelect() AndAlso IsMnemonic(charCode, Me.TextButton)) Then
+        If (Me.UseMnemonic AndAlso Me.IsSelectable() AndAlso IsMnemonic(charCode, Me.TextButton)) Then
             ' The access key activates the button only if focus actually moved to it. Otherwise
             ' the key is reported as unhandled.
             If (Focus()) Then
