@@ -102,9 +102,7 @@ End Sub
     End Function 'ProcessMnemonic
 
     Private Function GetAppropriateFocus(ByVal kea As KeyEventArgs) As Boolean
-        Dim boValue As Boolean = False
-        If (Not kea.Alt AndAlso Not kea.Control AndAlso Not kea.Shift) Then boValue = True
-        Return boValue
+        Return Not kea.Alt AndAlso Not kea.Control AndAlso Not kea.Shift
     End Function 'GetAppropriateFocus
 
     Private Function GetMouseOver() As Boolean
