@@ -101,9 +101,9 @@ End Sub
         Return MyBase.ProcessMnemonic(charCode)
     End Function 'ProcessMnemonic
 
-    Private Function GetAppropriateFocus(ByVal kea As KeyEventArgs) As Boolean
+    Private Function NoModifierKeys(ByVal kea As KeyEventArgs) As Boolean
         Return Not kea.Alt AndAlso Not kea.Control AndAlso Not kea.Shift
-    End Function 'GetAppropriateFocus
+    End Function 'NoModifierKeys
 
     Private Function GetMouseOver() As Boolean
         Dim rect As Rectangle = Me.ClientRectangle
@@ -261,7 +261,7 @@ End Sub
         MyBase.OnKeyDown(e)
         ' Space or Enter counts only with no Alt, Control or Shift held, so Shift+Enter does not
         ' press the button.
-        If GetAppropriateFocus(e) Then
+        If NoModifierKeys(e) Then
             If (e.KeyCode = Keys.Space OrElse e.KeyCode = Keys.Enter) Then
                 ' Fakes a left mouse press at (0,0) so the keyboard gets the same pressed look and
                 ' glow as the mouse.
@@ -274,7 +274,7 @@ End Sub
 
     Protected Overrides Sub OnKeyUp(ByVal e As System.Windows.Forms.KeyEventArgs)
         MyBase.OnKeyUp(e)
-        If GetAppropriateFocus(e) Then
+        If NoModifierKeys(e) Then
             If (e.KeyCode = Keys.Space OrElse e.KeyCode = Keys.Enter) Then
                 clickArmed = True
                 ' Only this key path sets clickArmed, so a mouse release leaves it False and
