@@ -38,7 +38,7 @@ Partial Friend Class AboutForm
             linkProcess.StartInfo.WindowStyle = ProcessWindowStyle.Maximized
             ' Start goes through the shell with the default handler; any failure is swallowed by
             ' the empty Catch.
-            Dim started As Boolean = linkProcess.Start()
+            linkProcess.Start()
         Catch
         Finally
             If Not linkProcess Is Nothing Then
