@@ -463,11 +463,7 @@ End Sub
         Dim col As Color
 
 
-        If Me.Focused Then
-            col = ColorBottom
-        Else
-            col = ColorBottom
-        End If
+        col = ColorBottom
 
 
         Using path As GraphicsPath = Me.GetPath(rect, Me.CornerRadius, Me.CornerRadius, Me.CornerRadius, Me.CornerRadius), borderPen As Pen = New Pen(col)
