@@ -682,8 +682,7 @@ Namespace Brarevia.NetButton
 		''' (4,4,98,15), and Width += inset restores the right edge, giving width 102.
 		''' </summary>
 		Private Sub DrawText(ByVal g As Graphics)
-			Dim splitWidth As Integer = SplitSize
-			If splitWidth >= Me.ClientSize.Width Then
+			If SplitSize >= Me.ClientSize.Width Then
 				Return
 			End If
 
