@@ -844,8 +844,6 @@ Namespace Brarevia.NetButton
 					textSize = extent
 				End If
 
-				contentSize = New Size(textSize.Width + Padding.Horizontal, textSize.Height + Padding.Vertical)
-
 				' Add Button Chrome
 				contentSize = textSize
 				contentSize.Width += Padding.Left + Padding.Right
