@@ -45,7 +45,7 @@ Namespace App.Dialogs
         proc = New System.Diagnostics.Process
         proc.StartInfo.FileName = target
         proc.StartInfo.WindowStyle = System.Diagnostics.ProcessWindowStyle.Maximized
-        Dim started As Boolean = proc.Start()
+        proc.Start()
       Catch
       Finally
         If Not proc Is Nothing Then
