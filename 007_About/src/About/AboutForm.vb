@@ -42,7 +42,7 @@ Friend Class AboutForm
             ' to open it in the default browser.
             proc.StartInfo.FileName = url
             proc.StartInfo.WindowStyle = ProcessWindowStyle.Maximized
-            Dim started As Boolean = proc.Start()
+            proc.Start()
         Catch ExcepEmp As Exception
         Finally
             ' This releases only the Process object; the opened browser keeps running.

@@ -33,8 +33,7 @@ Friend Class ButtonListDialog
             'if it is less than the highest index (Items.Count - 1 is the bottom most item)
             'it means there is an item below this one.
             Me.DisplayedListView.Items.RemoveAt(index)
-            Dim tempListViewItem As ListViewItem
-            tempListViewItem = Me.DisplayedListView.Items.Insert(index + 1, selectedItem)
+            Me.DisplayedListView.Items.Insert(index + 1, selectedItem)
 
         End If
     End Sub
@@ -57,7 +56,7 @@ Friend Class ButtonListDialog
                 blankToBeAdded.Selected = True
                 blankToBeAdded.Name = "gfffgfggfgfh"
                 blankToBeAdded.ImageKey = "gfffgfggfgfh"
-                Dim y As ListViewItem = Me.DisplayedListView.Items.Insert(end1, blankToBeAdded)
+                Me.DisplayedListView.Items.Insert(end1, blankToBeAdded)
             Else
                 Dim xOp As ListViewItem = Me.AvailableListView.SelectedItems(0).Clone
                 xOp.Name = Me.AvailableListView.SelectedItems(0).Name
@@ -70,7 +69,7 @@ Friend Class ButtonListDialog
                 'tried to change focus, so that pushing enter fires the loop again and just adds items over and over!
                 If Me.AvailableListView.Items.Count > selectedIndex Then
                     Me.AvailableListView.Items(selectedIndex).Selected = True
-                    Dim hasFocus As Boolean = Me.AvailableListView.Focus
+                    Me.AvailableListView.Focus()
                 Else
                     Me.AvailableListView.Items(Me.AvailableListView.Items.Count - 1).Selected = True
                     Me.AvailableListView.Focus()
@@ -92,7 +91,7 @@ Friend Class ButtonListDialog
 
                 Dim xOp As ListViewItem = Me.DisplayedListView.SelectedItems(0).Clone
                 xOp.Name = Me.DisplayedListView.SelectedItems(0).Name
-                Dim x As ListViewItem = Me.AvailableListView.Items.Add(xOp)
+                Me.AvailableListView.Items.Add(xOp)
                 Me.DisplayedListView.SelectedItems(0).Remove()
             End If
             If Me.DisplayedListView.Items.Count > 0 Then
@@ -100,10 +99,10 @@ Friend Class ButtonListDialog
 
                 If Me.DisplayedListView.Items.Count > selectedItemIndex Then
                     Me.DisplayedListView.Items(selectedItemIndex).Selected = True
-                    Dim hasFocus As Boolean = Me.DisplayedListView.Focus
+                    Me.DisplayedListView.Focus()
                 Else
                     Me.DisplayedListView.Items(Me.DisplayedListView.Items.Count - 1).Selected = True
-                    Dim hasFocus As Boolean = Me.DisplayedListView.Focus
+                    Me.DisplayedListView.Focus()
                 End If
 
             End If
@@ -164,7 +163,7 @@ Friend Class ButtonListDialog
                     itemToAdd = CType(itemDragged.Clone(), ListViewItem)
                     itemToAdd.Name = itemDragged.Name
                     itemToAdd.Selected = True
-                    Dim itemAdded As ListViewItem = lvSender.Items.Insert(lvSender.Items.Count, itemToAdd)
+                    lvSender.Items.Insert(lvSender.Items.Count, itemToAdd)
 
                 Else
 
@@ -230,7 +229,7 @@ Friend Class ButtonListDialog
                         itemToAdd.Name = itemDragged.Name
                         itemToAdd.Selected = True
 
-                        Dim itemAdded As ListViewItem = lvSender.Items.Insert(lvSender.Items.Count, itemToAdd)
+                        lvSender.Items.Insert(lvSender.Items.Count, itemToAdd)
                         lvSender.Items(lvSender.Items.Count - 1).Selected = True
 
                     ElseIf Me.DisplayedListView.Items.Count = 0 Then
@@ -255,7 +254,7 @@ Friend Class ButtonListDialog
                         itemToAdd = CType(itemDragged.Clone(), ListViewItem)
                         itemToAdd.Name = itemDragged.Name
 
-                        Dim itemAdded As ListViewItem = lvSender.Items.Insert(itemDrop.Index, itemToAdd)
+                        lvSender.Items.Insert(itemDrop.Index, itemToAdd)
                         lvSender.Items(itemDrop.Index - 1).Selected = True
 
                     End If
@@ -320,7 +319,7 @@ Friend Class ButtonListDialog
     End Sub
 
     Private Sub DisplayAndOrder_Shown(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Shown
-        Dim setFocus As Boolean = Me.AvailableListView.Focus
+        Me.AvailableListView.Focus()
         If Me.AvailableListView.Items.Count > 0 Then
             Me.AvailableListView.Items(0).Selected = True
         End If

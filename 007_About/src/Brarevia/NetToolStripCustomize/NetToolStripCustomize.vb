@@ -140,7 +140,7 @@ Public Class NetToolStripCustomize
       If Not Me.m_ToolStrip.GetItemAt(e.Location) Is Nothing Then
          Exit Sub
       End If
-      Dim res As DialogResult = Me.ShowDialog()
+      Me.ShowDialog()
    End Sub
 
    ' return a list with the items in the toolstrip (except separators)
@@ -246,7 +246,7 @@ Public Class NetToolStripCustomize
             If sItem = "separator" Then
                Dim newToolStripSeparator As New ToolStripSeparator()
                newToolStripSeparator.Name = "separator" & (New Random).Next.ToString()
-               Dim newIndex As Integer = Me.m_ToolStrip.Items.Add(newToolStripSeparator)
+               Me.m_ToolStrip.Items.Add(newToolStripSeparator)
             Else
                For Each nextItem In toolStripItems
                   If sItem = nextItem.Name Then
@@ -371,7 +371,7 @@ Public Class NetToolStripCustomize
                         dlg.IconImages.Images.Add(item.Name, item.Image)
                         lvItem.ImageKey = item.Name
                      End If
-                     Dim addedItem As ListViewItem = dlg.AvailableListView.Items.Add(lvItem)
+                     dlg.AvailableListView.Items.Add(lvItem)
                   End If
                End If
             Next
@@ -407,7 +407,7 @@ Public Class NetToolStripCustomize
                      If TypeOf item Is ToolStripSeparator Then
                         Dim newToolStripSeparator As New ToolStripSeparator()
                         newToolStripSeparator.Name = "separator" & (New Random).Next.ToString()
-                        Dim newIndex As Integer = Me.m_ToolStrip.Items.Add(newToolStripSeparator)
+                        Me.m_ToolStrip.Items.Add(newToolStripSeparator)
                         Continue For
                      End If
                      For Each item2 As ToolStripItem In ts
@@ -446,7 +446,7 @@ Public Class NetToolStripCustomize
                      If lvItem.Name = "gfffgfggfgfh" Then
                         Dim newToolStripSeparator As New ToolStripSeparator()
                         newToolStripSeparator.Name = "separator" & (New Random).Next.ToString()
-                        Dim newIndex As Integer = Me.m_ToolStrip.Items.Add(newToolStripSeparator)
+                        Me.m_ToolStrip.Items.Add(newToolStripSeparator)
                         Me.m_sCurrentSetting &= ";separator"
                         Continue For
                      End If
