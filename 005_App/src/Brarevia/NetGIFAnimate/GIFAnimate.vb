@@ -66,7 +66,7 @@ Public Class GIFAnimate
     ''' has none or FImage is Nothing. Callers treat Nothing as "no frames".
     ''' </summary>
     Private Function GetFrameDimension() As FrameDimension
-        Dim Guid As Guid = New Guid("6aedbd6d-3fb5-418a-83a6-7f45229dc872")
+        Dim Guid As Guid = System.Drawing.Imaging.FrameDimension.Time.Guid
         Dim FrameDimension As FrameDimension = Nothing
         If (FImage IsNot Nothing) Then
             Dim IndexGuid As Integer = 0
