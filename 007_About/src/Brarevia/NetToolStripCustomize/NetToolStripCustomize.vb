@@ -325,7 +325,7 @@ Public Class NetToolStripCustomize
                If item.Visible Or item.IsOnOverflow Then
                   If TypeOf (item) Is ToolStripSeparator Then
                      Dim lvItem As New ListViewItem
-                     lvItem.Text = sStrings(7)
+                     lvItem.Text = sStrings(NetToolStripCustomizeStrings.Separator)
                      ' The OK branch recognises separators by this fixed Name. Only the Text is
                      ' localized.
                      lvItem.Name = "gfffgfggfgfh"
