@@ -58,10 +58,10 @@ Friend Class ButtonListDialog
                 blankToBeAdded.ImageKey = "gfffgfggfgfh"
                 Me.DisplayedListView.Items.Insert(end1, blankToBeAdded)
             Else
-                Dim xOp As ListViewItem = Me.AvailableListView.SelectedItems(0).Clone
-                xOp.Name = Me.AvailableListView.SelectedItems(0).Name
-                xOp.Selected = True
-                Me.DisplayedListView.Items.Insert(end1, xOp)
+                Dim clonedItem As ListViewItem = Me.AvailableListView.SelectedItems(0).Clone
+                clonedItem.Name = Me.AvailableListView.SelectedItems(0).Name
+                clonedItem.Selected = True
+                Me.DisplayedListView.Items.Insert(end1, clonedItem)
                 Me.AvailableListView.SelectedItems(0).Remove()
             End If
 
@@ -89,9 +89,9 @@ Friend Class ButtonListDialog
             Else
 
 
-                Dim xOp As ListViewItem = Me.DisplayedListView.SelectedItems(0).Clone
-                xOp.Name = Me.DisplayedListView.SelectedItems(0).Name
-                Me.AvailableListView.Items.Add(xOp)
+                Dim clonedItem As ListViewItem = Me.DisplayedListView.SelectedItems(0).Clone
+                clonedItem.Name = Me.DisplayedListView.SelectedItems(0).Name
+                Me.AvailableListView.Items.Add(clonedItem)
                 Me.DisplayedListView.SelectedItems(0).Remove()
             End If
             If Me.DisplayedListView.Items.Count > 0 Then
