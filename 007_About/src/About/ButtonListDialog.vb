@@ -43,11 +43,11 @@ Friend Class ButtonListDialog
             'the index to insert the item
             Dim selectedIndex As Integer = Me.AvailableListView.SelectedItems(0).Index
             'one more than the greatest index in this list, to add to the end
-            Dim end1 As Integer = Me.DisplayedListView.Items.Count
-            'if there are selected items we update the insert at place to just insert above selected item (end1) will no longer
+            Dim insertIndex As Integer = Me.DisplayedListView.Items.Count
+            'if there are selected items we update the insert at place to just insert above selected item (insertIndex) will no longer
             'be the index value we want
             If Me.DisplayedListView.SelectedItems.Count > 0 Then
-                end1 = Me.DisplayedListView.SelectedItems(0).Index
+                insertIndex = Me.DisplayedListView.SelectedItems(0).Index
             End If
             'if it is a blank then we add one to allow multiple entries (a text entry thing)
             If Me.AvailableListView.SelectedItems(0).Name = "gfffgfggfgfh" Then
@@ -56,12 +56,12 @@ Friend Class ButtonListDialog
                 blankToBeAdded.Selected = True
                 blankToBeAdded.Name = "gfffgfggfgfh"
                 blankToBeAdded.ImageKey = "gfffgfggfgfh"
-                Me.DisplayedListView.Items.Insert(end1, blankToBeAdded)
+                Me.DisplayedListView.Items.Insert(insertIndex, blankToBeAdded)
             Else
                 Dim clonedItem As ListViewItem = Me.AvailableListView.SelectedItems(0).Clone
                 clonedItem.Name = Me.AvailableListView.SelectedItems(0).Name
                 clonedItem.Selected = True
-                Me.DisplayedListView.Items.Insert(end1, clonedItem)
+                Me.DisplayedListView.Items.Insert(insertIndex, clonedItem)
                 Me.AvailableListView.SelectedItems(0).Remove()
             End If
 
