@@ -266,11 +266,11 @@ Friend Class ButtonListDialog
             lvSender.Focus()
 
         End If
-        ItemDrag_ActionOver(sender, e)
+        lsvDisplayed_SelectedIndexChanged(sender, e)
 
     End Sub
 
-    Private Sub ItemDrag_ActionOver(ByVal sender As Object, ByVal e As System.EventArgs) _
+    Private Sub lsvDisplayed_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) _
     Handles DisplayedListView.SelectedIndexChanged
         If Me.DisplayedListView.SelectedItems.Count = 0 Then
             'some angering things happen
