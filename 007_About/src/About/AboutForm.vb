@@ -43,7 +43,7 @@ Friend Class AboutForm
             proc.StartInfo.FileName = url
             proc.StartInfo.WindowStyle = ProcessWindowStyle.Maximized
             proc.Start()
-        Catch ExcepEmp As Exception
+        Catch
         Finally
             ' This releases only the Process object; the opened browser keeps running.
             If proc IsNot Nothing Then
@@ -71,7 +71,7 @@ Friend Class AboutForm
 
                 End If
             Next
-        Catch ExcepEmp As Exception
+        Catch
             GetVersion = "V3.x.99999"
         Finally
             If attr IsNot Nothing Then
