@@ -69,7 +69,7 @@ Public Class NetToolStripCustomize
          ", set Autosaverestore to True."
    End Sub
 
-   Private container As System.ComponentModel.IContainer
+   Private components As System.ComponentModel.IContainer
    <DescriptionAttribute("This event will be raised after ToolStrip customization dialog was be displayed")> _
    Public Event ShowDialogAfter As ShowDialogAfterEventHandler
    <DescriptionAttribute("This event will be raised before ToolStrip customization dialog will be displayed.")> _
@@ -110,8 +110,8 @@ Public Class NetToolStripCustomize
       CleanResources()
       Try
          If disposing Then
-            If Not (container Is Nothing) Then
-               container.Dispose()
+            If Not (components Is Nothing) Then
+               components.Dispose()
             End If
          End If
       Finally
@@ -126,7 +126,7 @@ Public Class NetToolStripCustomize
    'Do not modify it using the code editor.
    <System.Diagnostics.DebuggerStepThrough()> _
    Private Sub InitializeComponent()
-      Me.container = New System.ComponentModel.Container
+      Me.components = New System.ComponentModel.Container
    End Sub
 
 #End Region
