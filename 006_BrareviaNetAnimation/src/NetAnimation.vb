@@ -157,7 +157,7 @@ Partial Public Class NetAnimation
             bIsOpen = False
             ' Sending the open message with no file name makes the animation control close its
             ' current clip.
-            Dim result As IntPtr = NativeMethods.SendMessage(Me.Handle, NativeMethods.ACM_OPEN, IntPtr.Zero, IntPtr.Zero)
+            NativeMethods.SendMessage(Me.Handle, NativeMethods.ACM_OPEN, IntPtr.Zero, IntPtr.Zero)
             Invalidate()
         End If
     End Sub
@@ -455,7 +455,7 @@ Partial Public Class NetAnimation
 
         ' wParam carries the repetition count and lParam the packed start and end frames. For
         ' example, Seek(5) sends 1 repetition with both frames at 5.
-        Dim ok As IntPtr = NativeMethods.SendMessage(Me.Handle, 1125, New IntPtr(Repetitions), New IntPtr(prmFrames))
+        NativeMethods.SendMessage(Me.Handle, 1125, New IntPtr(Repetitions), New IntPtr(prmFrames))
     End Sub
 
     ''' <summary>
@@ -505,7 +505,7 @@ Partial Public Class NetAnimation
         If Not Me.IsOpen Then Return
         If Not Me.IsHandleCreated Then Return
 
-        Dim result As IntPtr = NativeMethods.SendMessage(Me.Handle, 1126, IntPtr.Zero, IntPtr.Zero)
+        NativeMethods.SendMessage(Me.Handle, 1126, IntPtr.Zero, IntPtr.Zero)
         ' Playing is cleared here without raising StateChanged.
         bPlaying = False
     End Sub
@@ -544,7 +544,7 @@ Partial Public Class NetAnimation
             Try
                 hgraph = Graphics.FromHdc(m.WParam)
                 Dim rc As New NativeMethods.RECT
-                Dim ok As Boolean = NativeMethods.GetWindowRect(New Runtime.InteropServices.HandleRef(Me, Me.Handle), rc)
+                NativeMethods.GetWindowRect(New Runtime.InteropServices.HandleRef(Me, Me.Handle), rc)
                 eventargs = New PaintEventArgs(hgraph, Me.RectangleToClient(rc.ToRectangle()))
                 OnPaintBackground(eventargs)
                 ' A nonzero result is returned and the base handler is not called, so the default

@@ -34,7 +34,7 @@ Partial Friend Class AboutDialog
             Process.StartInfo.WindowStyle = ProcessWindowStyle.Maximized
             ' Opens the URL or mailto target in its default program; any failure is silently
             ' ignored.
-            Dim Start As Boolean = Process.Start
+            Process.Start()
         Catch
         Finally
             If Not Process Is Nothing Then

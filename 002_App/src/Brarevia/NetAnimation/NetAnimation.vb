@@ -168,7 +168,7 @@ Namespace Brarevia.NetAnimation
         End If
 
         ' Playing is cleared here directly rather than waiting for a stop notification.
-        Dim res As IntPtr = App.NativeMethods.SendMessage(Handle, 1126, IntPtr.Zero, IntPtr.Zero) ' ACM_STOP
+        App.NativeMethods.SendMessage(Handle, 1126, IntPtr.Zero, IntPtr.Zero) ' ACM_STOP
         _playing = False ' The animation is no more played
     End Sub
 
@@ -218,7 +218,7 @@ Namespace Brarevia.NetAnimation
                 Dim rc As App.NativeMethods.RECT = Nothing
                 ' The clip box limits the paint arguments to the region Windows actually wants
                 ' erased.
-                Dim dummy As Boolean = App.NativeMethods.GetClipBox(New HandleRef(Me, m.WParam), rc)
+                App.NativeMethods.GetClipBox(New HandleRef(Me, m.WParam), rc)
 
                 e = New PaintEventArgs(dc, rc.ToRectangle()) ' Get the paint event arguments
                 OnPaintBackground(e)
@@ -415,7 +415,7 @@ Namespace Brarevia.NetAnimation
 
         ' Message 1125 is ACM_PLAY. The wParam holds the repetition count, and DEF_REPET (-1)
         ' repeats the clip indefinitely.
-        Dim res As IntPtr = App.NativeMethods.SendMessage(Handle, 1125, New IntPtr(Repetitions), frames)
+        App.NativeMethods.SendMessage(Handle, 1125, New IntPtr(Repetitions), frames)
     End Sub
 
     Protected Overrides Sub RecreateControl()
