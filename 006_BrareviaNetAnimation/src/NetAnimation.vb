@@ -340,7 +340,7 @@ Partial Public Class NetAnimation
         Dim ok As IntPtr = New IntPtr(0)
         ' targetFile is reused for the resolved path. For built-in types the caller's argument is
         ' ignored. For AviFile this is the sFileName stored above.
-        targetFile = GetDefaultAnimation()
+        targetFile = GetAnimationFileName()
         ' An empty path from a failed resolve, or a missing file, leaves ok at zero. IsOpen is
         ' then False and later Play calls return without playing.
         If targetFile.Length > 0 AndAlso File.Exists(targetFile) Then
@@ -355,7 +355,7 @@ Partial Public Class NetAnimation
     ''' </summary>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Private Function GetDefaultAnimation() As String
+    Private Function GetAnimationFileName() As String
         Dim FileNamePath As String = ""
         Dim filepath As String = ""
         Try

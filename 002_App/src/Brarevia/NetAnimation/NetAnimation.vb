@@ -314,7 +314,7 @@ Namespace Brarevia.NetAnimation
             _filename = fileToOpen 'change file name
         End If
         Dim res As IntPtr = IntPtr.Zero
-        fileToOpen = GetAnimaionFileName()
+        fileToOpen = GetAnimationFileName()
 
 
         ' An empty name, from an error or from an unset FileName, or a missing file leaves the
@@ -335,7 +335,7 @@ Namespace Brarevia.NetAnimation
     ''' holds it open, is used as it is; any other I/O failure returns an empty string, so the open
     ''' fails quietly.
     ''' </summary>
-    Private Function GetAnimaionFileName() As String
+    Private Function GetAnimationFileName() As String
         Dim res As String = ""
         Try
             Dim s As String = My.Computer.FileSystem.SpecialDirectories.Temp
