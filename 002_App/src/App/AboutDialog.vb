@@ -6,7 +6,7 @@ Partial Friend Class AboutDialog
         Me.Close()
     End Sub
 
-    Private Sub AboutBox_Load(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Load
+    Private Sub AboutDialog_Load(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Load
         LabVersion.Text = "版本 " & AssemblyVersion()
         ' Outer size fits the OK button plus a 20 px margin: designer values give Right 252, so
         ' Width 272.
@@ -18,15 +18,15 @@ Partial Friend Class AboutDialog
     Private Sub LabWeb_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LabWeb.Click
         ' Closing first keeps this TopMost dialog from covering the browser or mail window.
         Me.Close()
-        AssemblyInfo_Click("http://www.sampleblog.example")
+        OpenTarget("http://www.sampleblog.example")
     End Sub
 
     Private Sub LabMail_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LabMail.Click
         Me.Close()
-        AssemblyInfo_Click("mailTo:author@sampleblog.example?Subject=AniCtrl 3 (GitHub)")
+        OpenTarget("mailTo:author@sampleblog.example?Subject=AniCtrl 3 (GitHub)")
     End Sub
 
-    Private Sub AssemblyInfo_Click(ByVal Target As String)
+    Private Sub OpenTarget(ByVal Target As String)
         Dim Process As Process = Nothing
         Try
             Process = New Process
