@@ -41,7 +41,7 @@ Partial Public Class NetAnimation
     ''' <summary>
     ''' Passed as the repetition count for endless play.
     ''' </summary>
-    Private Const DefaultCommand As Integer = -1
+    Private Const DefaultRepetitions As Integer = -1
     ''' <summary>
     ''' Passed as the end frame to mean the last frame of the clip.
     ''' </summary>
@@ -49,7 +49,7 @@ Partial Public Class NetAnimation
     ''' <summary>
     ''' Upper bound for start and end frames, 65535, so each fits in 16 bits when combined.
     ''' </summary>
-    Private Const DefaultLParam As Integer = &HFFFF
+    Private Const MaxFrame As Integer = &HFFFF
     Private Const DefaultNotify As Integer = &H0
     Private Const DefaultTransparent As Boolean = True
     Private Const DefaultUseTimer As Boolean = False
@@ -254,7 +254,7 @@ Partial Public Class NetAnimation
     ''' <remarks></remarks>
     <Description("Plays the specified file")> _
      Public Sub Play(ByVal sFileName As String)
-        Play(sFileName, DefaultCommand)
+        Play(sFileName, DefaultRepetitions)
     End Sub
 
     ''' <summary>
@@ -286,7 +286,7 @@ Partial Public Class NetAnimation
     ''' <remarks></remarks>
     <Description("Plays the animation specified by the AnimationSource property")> _
     Public Sub Play()
-        Play(DefaultCommand, 0, DefaultFrame)
+        Play(DefaultRepetitions, 0, DefaultFrame)
     End Sub
 
     ''' <summary>
@@ -447,8 +447,8 @@ Partial Public Class NetAnimation
 
         ' Each frame index is capped at 65535 before the two are packed together. -1 is unaffected
         ' by Math.Min, so the "last frame" value passes through.
-        StartFrame = Math.Min(StartFrame, DefaultLParam)
-        EndFrame = Math.Min(EndFrame, DefaultLParam)
+        StartFrame = Math.Min(StartFrame, MaxFrame)
+        EndFrame = Math.Min(EndFrame, MaxFrame)
 
         'Combine start and end frame
         Dim prmFrames As Integer = NativeMethods.MakeLong(StartFrame, EndFrame)

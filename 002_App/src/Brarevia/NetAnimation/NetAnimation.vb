@@ -37,7 +37,7 @@ Namespace Brarevia.NetAnimation
     ''' <summary>
     ''' The upper cap for frame numbers, which ACM_PLAY takes in 16 bits.
     ''' </summary>
-    Private Const MAXLONG As Integer = 65535
+    Private Const MAX_FRAME As Integer = 65535
     Private Const DEF_START_FRAME As Integer = 0
     Private Const DEF_TRANSPARENT As Boolean = True
     Private Const DEF_USE_TIMER As Boolean = False
@@ -406,8 +406,8 @@ Namespace Brarevia.NetAnimation
             Return
         End If
 
-        EndFrame = Math.Min(EndFrame, MAXLONG)
-        StartFrame = Math.Min(StartFrame, MAXLONG)
+        EndFrame = Math.Min(EndFrame, MAX_FRAME)
+        StartFrame = Math.Min(StartFrame, MAX_FRAME)
 
         ' ACM_PLAY takes the first frame in the low word and the last frame in the high word of
         ' lParam. That is why each value is capped to 65535 above.
