@@ -1,8 +1,6 @@
 Imports System.ComponentModel
 Imports System
 Imports System.IO
-Imports System.Windows.Forms.VisualStyles
-Imports System.Windows.Forms.VisualStyles.VisualStyleElement
 
 <DefaultEvent("StateChanged"), ToolboxBitmap(GetType(NetAnimation), "NetAnimation.bmp"), DefaultProperty("FileName")> _
 Partial Public Class NetAnimation
