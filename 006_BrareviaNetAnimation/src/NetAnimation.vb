@@ -398,8 +398,6 @@ Partial Public Class NetAnimation
                     File.WriteAllBytes(filepath, My.Resources.FindComputer)
 
                 Case AnimationType.FindFile
-                    filepath = tempdir & "FindFile.avi"
-
                     filepath = System.IO.Path.Combine(My.Computer.FileSystem.SpecialDirectories.Temp, "FindFile.avi")
                     If File.Exists(filepath) Then File.Delete(filepath)
                     File.WriteAllBytes(filepath, My.Resources.FindFile)

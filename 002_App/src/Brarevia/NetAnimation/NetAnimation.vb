@@ -368,7 +368,6 @@ Namespace Brarevia.NetAnimation
                     If System.IO.File.Exists(res) Then System.IO.File.Delete(res)
                     System.IO.File.WriteAllBytes(res, My.Resources.FindComputer)
                 Case NetAnimation.AnimationType.FindFile
-                    res = s & "FindFile.avi"
                     res = System.IO.Path.Combine(My.Computer.FileSystem.SpecialDirectories.Temp, "FindFile.avi")
                     If System.IO.File.Exists(res) Then System.IO.File.Delete(res)
                     System.IO.File.WriteAllBytes(res, My.Resources.FindFile)
