@@ -48,7 +48,6 @@ Partial Public Class NetAnimation
     ''' Upper bound for start and end frames, 65535, so each fits in 16 bits when combined.
     ''' </summary>
     Private Const MaxFrame As Integer = &HFFFF
-    Private Const DefaultNotify As Integer = &H0
     Private Const DefaultTransparent As Boolean = True
     Private Const DefaultUseTimer As Boolean = False
 
