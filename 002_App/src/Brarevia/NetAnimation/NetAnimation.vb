@@ -338,33 +338,33 @@ Namespace Brarevia.NetAnimation
     Private Function GetAnimationFileName() As String
         Dim res As String = ""
         Try
-            Dim s As String = My.Computer.FileSystem.SpecialDirectories.Temp
+            Dim tempDir As String = My.Computer.FileSystem.SpecialDirectories.Temp
             ' The folder path is concatenated with the file name directly, so it needs a trailing
             ' separator.
-            If Not s.EndsWith("\") Then s &= "\"
+            If Not tempDir.EndsWith("\") Then tempDir &= "\"
             Select Case _animationMode
                 Case NetAnimation.AnimationType.EmptyRecycleBin
-                    res = s & "EmptyRecycleBin.avi"
+                    res = tempDir & "EmptyRecycleBin.avi"
                     If System.IO.File.Exists(res) Then System.IO.File.Delete(res)
                     System.IO.File.WriteAllBytes(res, My.Resources.EmpryRecycleBin)
                 Case NetAnimation.AnimationType.FileCopy
-                    res = s & "FileCopy.avi"
+                    res = tempDir & "FileCopy.avi"
                     If System.IO.File.Exists(res) Then System.IO.File.Delete(res)
                     System.IO.File.WriteAllBytes(res, My.Resources.FileCopy)
                 Case NetAnimation.AnimationType.FileDelete
-                    res = s & "FileDelete.avi"
+                    res = tempDir & "FileDelete.avi"
                     If System.IO.File.Exists(res) Then System.IO.File.Delete(res)
                     System.IO.File.WriteAllBytes(res, My.Resources.FileDelete)
                 Case NetAnimation.AnimationType.FileDeleteToRecycle
-                    res = s & "FileDeleteToRecycle.avi"
+                    res = tempDir & "FileDeleteToRecycle.avi"
                     If System.IO.File.Exists(res) Then System.IO.File.Delete(res)
                     System.IO.File.WriteAllBytes(res, My.Resources.FileDeleteToRecycle)
                 Case NetAnimation.AnimationType.FileMove
-                    res = s & "FileMove.avi"
+                    res = tempDir & "FileMove.avi"
                     If System.IO.File.Exists(res) Then System.IO.File.Delete(res)
                     System.IO.File.WriteAllBytes(res, My.Resources.FileMove)
                 Case NetAnimation.AnimationType.FindComputer
-                    res = s & "FindComputer.avi"
+                    res = tempDir & "FindComputer.avi"
                     If System.IO.File.Exists(res) Then System.IO.File.Delete(res)
                     System.IO.File.WriteAllBytes(res, My.Resources.FindComputer)
                 Case NetAnimation.AnimationType.FindFile
@@ -372,11 +372,11 @@ Namespace Brarevia.NetAnimation
                     If System.IO.File.Exists(res) Then System.IO.File.Delete(res)
                     System.IO.File.WriteAllBytes(res, My.Resources.FindFile)
                 Case NetAnimation.AnimationType.FindFolder
-                    res = s & "FindFolder.avi"
+                    res = tempDir & "FindFolder.avi"
                     If System.IO.File.Exists(res) Then System.IO.File.Delete(res)
                     System.IO.File.WriteAllBytes(res, My.Resources.FindFolder)
                 Case NetAnimation.AnimationType.FindInternet
-                    res = s & "FindInternet.avi"
+                    res = tempDir & "FindInternet.avi"
                     If System.IO.File.Exists(res) Then System.IO.File.Delete(res)
                     System.IO.File.WriteAllBytes(res, My.Resources.FindInternet)
                 ' A user file is returned unchanged and is never copied.
