@@ -77,7 +77,7 @@ Partial Public Class NetAnimation
         MyClass.New()
 
         'Required for Windows.Forms Class Composition Designer support
-        If (Not (container) Is Nothing) Then
+        If container IsNot Nothing Then
             ' Adding the control to the container means disposing the container also disposes this
             ' control.
             container.Add(Me)
@@ -195,7 +195,7 @@ Partial Public Class NetAnimation
         ' Callers pass EventArgs.Empty rather than Nothing.
         If e Is Nothing Then Throw New ArgumentNullException("e")
         Dim handler As System.EventHandler = DirectCast(Me.Events(EventStateChanged), System.EventHandler)
-        If (Not (handler) Is Nothing) Then
+        If handler IsNot Nothing Then
             handler(Me, e)
         End If
     End Sub
