@@ -969,8 +969,8 @@ Public Class NetSplitButton : Inherits Control : Implements IButtonControl
         If SplitImageList IsNot Nothing AndAlso Not SplitImageList.Images.Empty Then
             Dim img As Image = SplitImageList.Images(0)
 
-            If Convert.ToInt32(CInt(SplitState)) < SplitImageList.Images.Count Then
-                img = SplitImageList.Images(Convert.ToInt32(CInt(SplitState)))
+            If CInt(SplitState) < SplitImageList.Images.Count Then
+                img = SplitImageList.Images(CInt(SplitState))
             End If
 
             ' In VB, shift binds more loosely than subtraction, so this halves the free space.
