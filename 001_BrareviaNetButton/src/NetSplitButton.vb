@@ -1353,7 +1353,7 @@ Public Class NetSplitButton : Inherits Control : Implements IButtonControl
                 ' This checks the content part. A held Space key counts as Pressed wherever
                 ' the cursor is. MouseButtons is the current physical button state, not the
                 ' last event's.
-                If MouseIsOverDropDownPart OrElse _splitSpaceKeyIsDown Then
+                If MouseIsOverContentPart OrElse _splitSpaceKeyIsDown Then
                     ' The main part is hot. Tells if it is also pressed.
                     SplitState = If(MouseButtons = System.Windows.Forms.MouseButtons.Left OrElse _
                         _splitSpaceKeyIsDown, SplitButtonState.Pressed, _
@@ -1961,7 +1961,7 @@ Public Class NetSplitButton : Inherits Control : Implements IButtonControl
     ''' <summary>
     ''' Indicates whether the mouse cursor is over the content part of the control.
     ''' </summary>
-    Private ReadOnly Property MouseIsOverDropDownPart() As Boolean
+    Private ReadOnly Property MouseIsOverContentPart() As Boolean
 
         Get
             ' This reads the live cursor position, so it can be called from keyboard and click
@@ -1969,7 +1969,7 @@ Public Class NetSplitButton : Inherits Control : Implements IButtonControl
             Return ContentRectangle.Contains(PointToClient(MousePosition))
         End Get
 
-    End Property 'MouseIsOverDropDownPart
+    End Property 'MouseIsOverContentPart
 
     ''' <summary>
     ''' Indicates whether the mouse cursor is over the split part of the control.
