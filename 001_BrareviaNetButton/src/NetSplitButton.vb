@@ -900,7 +900,7 @@ Public Class NetSplitButton : Inherits Control : Implements IButtonControl
 
                 Dim hot As Boolean = SplitState = SplitButtonState.DropDown OrElse SplitState = SplitButtonState.HotDropDown
                 Dim dark, light As Pen
-                Dim leftAdjustment, rightAdjustment As Integer
+                Dim topInset, bottomInset As Integer
 
                 ' SystemPens are shared system objects and must not be disposed. Only the
                 ' half-transparent pens created in the else branch are disposed after drawing.
@@ -914,33 +914,33 @@ Public Class NetSplitButton : Inherits Control : Implements IButtonControl
 
                 ' The divider stops short of the top and bottom edges, leaving one more pixel
                 ' at the top when the focus cue is drawn.
-                leftAdjustment = If((Focused AndAlso ShowFocusCues), 5, 4)
-                rightAdjustment = If((Not Focused OrElse Not ShowFocusCues), 5, 6)
+                topInset = If((Focused AndAlso ShowFocusCues), 5, 4)
+                bottomInset = If((Not Focused OrElse Not ShowFocusCues), 5, 6)
 
                 ' The classic, non-themed focused look adds a 1 px outline in
                 ' DrawDefaultButton, so the divider moves in once more.
                 If Focused AndAlso ShowFocusCues AndAlso Not Application.RenderWithVisualStyles AndAlso FlatStyle = FlatStyle.Standard Then
-                    leftAdjustment += 1
-                    rightAdjustment += 1
+                    topInset += 1
+                    bottomInset += 1
                 End If
 
                 ' For Flat, the insets grow with the border; BorderSize 1 leaves them as they
                 ' are.
                 If FlatStyle = FlatStyle.Flat Then
-                    leftAdjustment += FlatAppearance.BorderSize - 1
-                    rightAdjustment += FlatAppearance.BorderSize - 1
+                    topInset += FlatAppearance.BorderSize - 1
+                    bottomInset += FlatAppearance.BorderSize - 1
 
                     If Focused AndAlso ShowFocusCues Then
-                        leftAdjustment += 2
-                        rightAdjustment += 2
+                        topInset += 2
+                        bottomInset += 2
                     End If
                 End If
                 ' A dark line followed by a light line one pixel to its right gives the etched
                 ' divider look.
-                graphics.DrawLine(dark, Me.SplitBounds.Left, Me.SplitBounds.Top + leftAdjustment, _
-                                    Me.SplitBounds.Left, Me.SplitBounds.Bottom - rightAdjustment)
-                graphics.DrawLine(light, Me.SplitBounds.Left + 1, Me.SplitBounds.Top + leftAdjustment, _
-                                    Me.SplitBounds.Left + 1, Me.SplitBounds.Bottom - rightAdjustment)
+                graphics.DrawLine(dark, Me.SplitBounds.Left, Me.SplitBounds.Top + topInset, _
+                                    Me.SplitBounds.Left, Me.SplitBounds.Bottom - bottomInset)
+                graphics.DrawLine(light, Me.SplitBounds.Left + 1, Me.SplitBounds.Top + topInset, _
+                                    Me.SplitBounds.Left + 1, Me.SplitBounds.Bottom - bottomInset)
 
                 If Not hot Then
                     ' Clean-up.
