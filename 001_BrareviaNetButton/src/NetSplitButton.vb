@@ -1078,7 +1078,7 @@ Public Class NetSplitButton : Inherits Control : Implements IButtonControl
         clipRect.Width += borderSize
         graphics.SetClip(clipRect)
 
-        Dim whiteBrush As New SolidBrush(ForeColor)
+        Dim textBrush As New SolidBrush(ForeColor)
         Dim grayBrush As New SolidBrush(SystemColors.ControlDark)
         Dim rcg As Rectangle = contentRect
 
@@ -1178,7 +1178,7 @@ Public Class NetSplitButton : Inherits Control : Implements IButtonControl
         ' Renders text.
         If UseCompatibleTextRendering Then
 
-            graphics.DrawString(Text, Font, whiteBrush, rcb, stringFormat)
+            graphics.DrawString(Text, Font, textBrush, rcb, stringFormat)
         Else
             If Enabled Then
                 TextRenderer.DrawText(graphics, Text, Font, rcb, ForeColor, textFormatFlags)
@@ -1197,7 +1197,7 @@ Public Class NetSplitButton : Inherits Control : Implements IButtonControl
         End If
 
 
-        whiteBrush.Dispose()
+        textBrush.Dispose()
         grayBrush.Dispose()
         stringFormat.Dispose()
         graphics.ResetClip()
