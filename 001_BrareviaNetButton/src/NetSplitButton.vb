@@ -1079,7 +1079,6 @@ Public Class NetSplitButton : Inherits Control : Implements IButtonControl
         graphics.SetClip(clipRect)
 
         Dim textBrush As New SolidBrush(ForeColor)
-        Dim grayBrush As New SolidBrush(SystemColors.ControlDark)
         Dim rcg As Rectangle = contentRect
 
         rcg.X += Padding.Left
@@ -1198,7 +1197,6 @@ Public Class NetSplitButton : Inherits Control : Implements IButtonControl
 
 
         textBrush.Dispose()
-        grayBrush.Dispose()
         stringFormat.Dispose()
         graphics.ResetClip()
 
