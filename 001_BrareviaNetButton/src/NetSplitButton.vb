@@ -127,7 +127,7 @@ Public Class NetSplitButton : Inherits Control : Implements IButtonControl
     ''' <summary>
     ''' Represents imageIndex property backing field.
     ''' </summary>
-    Dim _imageIndex As Integer = -1
+    Dim _imageIndex As Integer = DefaultImageIndex
 
     ''' <summary>
     ''' Represents imageKey property backing field.
@@ -142,7 +142,7 @@ Public Class NetSplitButton : Inherits Control : Implements IButtonControl
     ''' <summary>
     ''' Represents SplitGlyphScaling property backing field.
     ''' </summary>
-    Dim _splitGlyphScaling As Single = 1.5F
+    Dim _splitGlyphScaling As Single = DefaultSplitGlyphScaling
 
     ''' <summary>
     ''' Represents SplitImageList property backing field.
@@ -152,7 +152,7 @@ Public Class NetSplitButton : Inherits Control : Implements IButtonControl
     ''' <summary>
     ''' Represents SplitSize property backing field.
     ''' </summary>
-    Dim _splitSize As Integer = 24
+    Dim _splitSize As Integer = DefaultSplitSize
 
     ''' <summary>
     ''' Represents TextAlign property backing field.
@@ -1826,7 +1826,7 @@ Public Class NetSplitButton : Inherits Control : Implements IButtonControl
     ''' <value>The zero-based index value of the image list image to display on the Button. The default value is -1.</value>
     ''' <returns>The zero-based index value of the image list image to display on the Button, or -1 if no ImageIndex is assigned.</returns>
     <Category("Appearance")> _
-     <DefaultValue(-1)> _
+     <DefaultValue(DefaultImageIndex)> _
      <DesignerSerializationVisibility(DesignerSerializationVisibility.Visible)> _
      <Browsable(True)> _
      <Description("The index of the image in the ImageList to display on the control.")> _
@@ -1991,7 +1991,7 @@ Public Class NetSplitButton : Inherits Control : Implements IButtonControl
     <Category("Appearance")> _
     <DesignerSerializationVisibility(DesignerSerializationVisibility.Visible)> _
     <Browsable(True)> _
-    <DefaultValue(1.5F)> _
+    <DefaultValue(DefaultSplitGlyphScaling)> _
     Public Property SplitGlyphScaling() As Single
 
         Get
@@ -2050,7 +2050,7 @@ Public Class NetSplitButton : Inherits Control : Implements IButtonControl
     <Category("Appearance")> _
     <DesignerSerializationVisibility(DesignerSerializationVisibility.Visible)> _
      <Browsable(True)> _
-     <DefaultValue(24)> _
+     <DefaultValue(DefaultSplitSize)> _
      Public Property SplitSize() As Integer
 
         Get

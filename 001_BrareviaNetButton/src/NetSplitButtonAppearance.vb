@@ -99,12 +99,12 @@ Public NotInheritable Class NetSplitButtonAppearance
     ''' <summary>
     ''' Keep in step with DefaultValue(1), or the designer will serialize the default.
     ''' </summary>
-    Private _BorderSize As Integer = 1
+    Private _BorderSize As Integer = DefaultBorderSize
     ''' <summary>
     ''' Specifies the size of border around button in pixels
     ''' </summary>
     <Category("Appearance")> _
-    <DefaultValue(1)> _
+    <DefaultValue(DefaultBorderSize)> _
     <Browsable(True)> _
     <DesignerSerializationVisibilityAttribute(System.ComponentModel.DesignerSerializationVisibility.Visible)> _
     <Description("Specifies the size of border around button in pixels")> _
