@@ -1079,31 +1079,31 @@ Public Class NetSplitButton : Inherits Control : Implements IButtonControl
         graphics.SetClip(clipRect)
 
         Dim textBrush As New SolidBrush(ForeColor)
-        Dim rcg As Rectangle = contentRect
+        Dim layoutRect As Rectangle = contentRect
 
-        rcg.X += Padding.Left
-        rcg.Y += Padding.Top
+        layoutRect.X += Padding.Left
+        layoutRect.Y += Padding.Top
         ' Two more pixels come off the right so text keeps clear of the divider.
-        rcg.Width -= Padding.Left + Padding.Right + 2
-        rcg.Height -= Padding.Top + Padding.Bottom
+        layoutRect.Width -= Padding.Left + Padding.Right + 2
+        layoutRect.Height -= Padding.Top + Padding.Bottom
 
         Dim textFormatFlags As TextFormatFlags = GetTextFormatFlags()
         Dim stringFormat As StringFormat = GetStringFormat()
-        Dim rcb As Rectangle
+        Dim textRect As Rectangle
         Dim sz As Drawing.Size
         If UseCompatibleTextRendering Then
-            Dim sf As SizeF = graphics.MeasureString(Text, Font, rcg.Width, stringFormat)
+            Dim sf As SizeF = graphics.MeasureString(Text, Font, layoutRect.Width, stringFormat)
 
             sz = sf.ToSize()
 
             sz.Width += 1
             sz.Width += 1  'added to prevent the text being cut by one char at times.
-            rcb = New Rectangle(New Point(0, 0), sz)
+            textRect = New Rectangle(New Point(0, 0), sz)
         Else
             ' Measuring with the same flags and bounds as DrawText keeps the wrap points
             ' identical.
-            sz = TextRenderer.MeasureText(Text, Font, rcg.Size, textFormatFlags)
-            rcb = New Rectangle(New Point(0, 0), sz)
+            sz = TextRenderer.MeasureText(Text, Font, layoutRect.Size, textFormatFlags)
+            textRect = New Rectangle(New Point(0, 0), sz)
         End If
 
         ' Renders image.
@@ -1116,27 +1116,27 @@ Public Class NetSplitButton : Inherits Control : Implements IButtonControl
 
             Select Case ImageAlign
                 Case ContentAlignment.TopLeft, ContentAlignment.MiddleLeft, ContentAlignment.BottomLeft
-                    location.X = rcg.Left
+                    location.X = layoutRect.Left
 
                 Case ContentAlignment.TopCenter, ContentAlignment.MiddleCenter, ContentAlignment.BottomCenter
-                    ' Centring truncates toward zero and shifts 1 px right. Example: rcg x9
+                    ' Centring truncates toward zero and shifts 1 px right. Example: layoutRect x9
                     ' w86 with a 16 px image gives 45.
-                    location.X = CInt(Fix(rcg.Width / 2.0F - location.Width / 2.0F)) + rcg.X + 1
+                    location.X = CInt(Fix(layoutRect.Width / 2.0F - location.Width / 2.0F)) + layoutRect.X + 1
 
                 Case ContentAlignment.TopRight, ContentAlignment.MiddleRight, ContentAlignment.BottomRight
-                    location.X = rcg.Right - location.Width
+                    location.X = layoutRect.Right - location.Width
 
             End Select
 
             Select Case ImageAlign
                 Case ContentAlignment.TopLeft, ContentAlignment.TopCenter, ContentAlignment.TopRight
-                    location.Y = rcg.Top
+                    location.Y = layoutRect.Top
 
                 Case ContentAlignment.MiddleLeft, ContentAlignment.MiddleCenter, ContentAlignment.MiddleRight
-                    location.Y = CInt(Fix(rcg.Height / 2.0F - location.Height / 2.0F)) + rcg.Y
+                    location.Y = CInt(Fix(layoutRect.Height / 2.0F - location.Height / 2.0F)) + layoutRect.Y
 
                 Case ContentAlignment.BottomLeft, ContentAlignment.BottomCenter, ContentAlignment.BottomRight
-                    location.Y = rcg.Bottom - location.Height
+                    location.Y = layoutRect.Bottom - location.Height
 
             End Select
 
@@ -1152,45 +1152,45 @@ Public Class NetSplitButton : Inherits Control : Implements IButtonControl
             ' Text is placed from TextAlign alone, independent of the image, so the two can
             ' overlap.
             Case ContentAlignment.TopLeft, ContentAlignment.MiddleLeft, ContentAlignment.BottomLeft
-                rcb.X = rcg.Left
+                textRect.X = layoutRect.Left
 
             Case ContentAlignment.TopCenter, ContentAlignment.MiddleCenter, ContentAlignment.BottomCenter
-                rcb.X = CInt(Fix(rcg.Width / 2.0F - rcb.Width / 2.0F)) + rcg.X
+                textRect.X = CInt(Fix(layoutRect.Width / 2.0F - textRect.Width / 2.0F)) + layoutRect.X
 
             Case ContentAlignment.TopRight, ContentAlignment.MiddleRight, ContentAlignment.BottomRight
-                rcb.X = rcg.Right - rcb.Width
+                textRect.X = layoutRect.Right - textRect.Width
 
         End Select
 
         Select Case TextAlign
             Case ContentAlignment.TopLeft, ContentAlignment.TopCenter, ContentAlignment.TopRight
-                rcb.Y = rcg.Top
+                textRect.Y = layoutRect.Top
 
             Case ContentAlignment.MiddleLeft, ContentAlignment.MiddleCenter, ContentAlignment.MiddleRight
-                rcb.Y = CInt(Fix(rcg.Height / 2.0F - rcb.Height / 2.0F)) + rcg.Y
+                textRect.Y = CInt(Fix(layoutRect.Height / 2.0F - textRect.Height / 2.0F)) + layoutRect.Y
 
             Case ContentAlignment.BottomLeft, ContentAlignment.BottomCenter, ContentAlignment.BottomRight
-                rcb.Y = rcg.Bottom - rcb.Height
+                textRect.Y = layoutRect.Bottom - textRect.Height
 
         End Select
 
         ' Renders text.
         If UseCompatibleTextRendering Then
 
-            graphics.DrawString(Text, Font, textBrush, rcb, stringFormat)
+            graphics.DrawString(Text, Font, textBrush, textRect, stringFormat)
         Else
             If Enabled Then
-                TextRenderer.DrawText(graphics, Text, Font, rcb, ForeColor, textFormatFlags)
+                TextRenderer.DrawText(graphics, Text, Font, textRect, ForeColor, textFormatFlags)
             Else
                 ' Themed disabled text is plain ControlDark. The classic look is embossed: a
                 ' light copy offset by 1,1 with the dark text on top.
                 If Application.RenderWithVisualStyles Then
-                    TextRenderer.DrawText(graphics, Text, Font, rcb, SystemColors.ControlDark, textFormatFlags)
+                    TextRenderer.DrawText(graphics, Text, Font, textRect, SystemColors.ControlDark, textFormatFlags)
                 Else
-                    rcb.Offset(1, 1)
-                    TextRenderer.DrawText(graphics, Text, Font, rcb, SystemColors.ControlLightLight, textFormatFlags)
-                    rcb.Offset(-1, -1)
-                    TextRenderer.DrawText(graphics, Text, Font, rcb, SystemColors.ControlDark, textFormatFlags)
+                    textRect.Offset(1, 1)
+                    TextRenderer.DrawText(graphics, Text, Font, textRect, SystemColors.ControlLightLight, textFormatFlags)
+                    textRect.Offset(-1, -1)
+                    TextRenderer.DrawText(graphics, Text, Font, textRect, SystemColors.ControlDark, textFormatFlags)
                 End If
             End If
         End If
