@@ -1250,9 +1250,6 @@ Public Class NetSplitButton : Inherits Control : Implements IButtonControl
             maxSize.Height = Math.Max(textSize.Height, image.Height)
         End If
         Dim proposedSize As New Drawing.Size(maxSize.Width + Padding.Horizontal, maxSize.Height + Padding.Vertical)
-        proposedSize = maxSize
-        proposedSize.Width += Padding.Left + Padding.Right
-        proposedSize.Height += Padding.Top + Padding.Bottom
 
         Dim oneSide As Integer
         ' oneSide is the inset on each side, and the shift doubles it for both sides. Flat
