@@ -13,8 +13,8 @@ Public Class Utils
 #Region "Windows Constants"
     Friend Const WhJournalRecord As Integer = 0
     Friend Const WmNull As Integer = 0
-    Friend Const WmCustom776 As Integer = 776
-    Friend Const WmCustom781 As Integer = 781
+    Friend Const WmDrawClipboard As Integer = 776
+    Friend Const WmChangeCbChain As Integer = 781
     Friend Const WhMouse As Integer = 7
     Friend Const WhMouseLl As Integer = 14
     Friend Const WmMouseMove As Integer = 512
@@ -376,7 +376,7 @@ End Class
 ''' The clipboard viewer messages under the names HookClipboard reads; the values are Utils'.
 ''' </summary>
 Friend NotInheritable Class Win32
-    Friend Const WM_DRAWCLIPBOARD As Integer = Utils.WmCustom776
-    Friend Const WM_CHANGECBCHAIN As Integer = Utils.WmCustom781
+    Friend Const WM_DRAWCLIPBOARD As Integer = Utils.WmDrawClipboard
+    Friend Const WM_CHANGECBCHAIN As Integer = Utils.WmChangeCbChain
 End Class
 End Namespace
