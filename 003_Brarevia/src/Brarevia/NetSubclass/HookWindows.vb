@@ -214,13 +214,13 @@ Namespace Brarevia.NetSubclass
                         Dim keyData As Keys = CType(wParam.ToInt32(), Keys)
                         ' The high bit of GetAsyncKeyState means the key is down right now, so
                         ' these flags reflect the current modifier state.
-                        If (GetAsyncKeyState(18) And &H8000) <> 0 Then
+                        If (GetAsyncKeyState(Keys.Menu) And &H8000) <> 0 Then
                             keyData = keyData Or Keys.Alt
                         End If
-                        If (GetAsyncKeyState(17) And &H8000) <> 0 Then
+                        If (GetAsyncKeyState(Keys.ControlKey) And &H8000) <> 0 Then
                             keyData = keyData Or Keys.Control
                         End If
-                        If (GetAsyncKeyState(16) And &H8000) <> 0 Then
+                        If (GetAsyncKeyState(Keys.ShiftKey) And &H8000) <> 0 Then
                             keyData = keyData Or Keys.Shift
                         End If
                         ' Modifier flags are OR-ed into the key code, matching the Windows Forms

@@ -66,7 +66,7 @@ Protected Overrides Sub WndProc(ByRef m As Message)
         RaiseEvent MessageAfter(m, PostValue)
         ' A nonzero PostValue is queued as WM_NULL to the same window and returns later as
         ' MessagePosted. Zero posts nothing.
-        If PostValue Then Utils.PostMessage(m.HWnd, 0, New IntPtr(m.Msg), New IntPtr(PostValue))
+        If PostValue Then Utils.PostMessage(m.HWnd, Utils.WmNull, New IntPtr(m.Msg), New IntPtr(PostValue))
     Else
         MyBase.WndProc(m)
     End If
