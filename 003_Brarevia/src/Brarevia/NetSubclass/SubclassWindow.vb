@@ -51,7 +51,7 @@ Protected Overrides Sub WndProc(ByRef m As Message)
     If Handled AndAlso _Filters.Count > 0 Then
         ' An empty filter list lets every message through. Posted WM_NULL messages are matched on
         ' WParam, which holds the original message number.
-        Handled = If(m.Msg = Utils.WmNull, _Filters.Contains(m.WParam.ToInt32()), _Filters.Contains(CInt(m.Msg)))
+        Handled = If(m.Msg = Utils.WmNull, _Filters.Contains(m.WParam.ToInt32()), _Filters.Contains(m.Msg))
     End If
     If Handled Then
         If m.Msg = Utils.WmNull Then
