@@ -35,7 +35,7 @@ Namespace App.Dialogs
 				proc = New System.Diagnostics.Process()
 				proc.StartInfo.FileName = link
 				proc.StartInfo.WindowStyle = System.Diagnostics.ProcessWindowStyle.Maximized
-				Dim started As Boolean = proc.Start()
+				proc.Start()
 			Catch ex As System.Exception
 			Finally
 				If proc IsNot Nothing Then

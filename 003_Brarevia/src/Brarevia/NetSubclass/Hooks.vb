@@ -314,7 +314,7 @@ Namespace Brarevia.NetSubclass
 			If (Not (Me._handler Is Nothing)) Then
 				' Removal needs the same delegate instance that was added, which is why it is
 				' cleared only afterwards.
-				Dim res As System.Boolean = SetConsoleCtrlHandler(Me._handler, False)
+				Call SetConsoleCtrlHandler(Me._handler, False)
 				Me._handler = Nothing
 				Me._fInstalled = False
 			End If
