@@ -148,7 +148,7 @@ Namespace Brarevia.NetSubclass
             Select Case htHookType
                 Case HookTypeEnum.WH_CALLWNDPROC
                     Dim oCWP As HookMessageRecord = DirectCast(Marshal.PtrToStructure(lParam, GetType(HookMessageRecord)), HookMessageRecord)
-                    RaiseEvent WHCALLWNDPROC(oCWP.LParam, oCWP.Message, oCWP.WParam, oCWP.Hwnd, bHandled)
+                    RaiseEvent WHCALLWNDPROC(oCWP.Hwnd, oCWP.Message, oCWP.WParam, oCWP.LParam, bHandled)
                     If bHandled Then
                         Return 0
                     Else
@@ -157,7 +157,7 @@ Namespace Brarevia.NetSubclass
 
                 Case HookTypeEnum.WH_CALLWNDPROCRET
                     Dim oCWPR As HookEventRecord = DirectCast(Marshal.PtrToStructure(lParam, GetType(HookEventRecord)), HookEventRecord)
-                    RaiseEvent WHCALLWNDPROCRET(oCWPR.LParam, oCWPR.Message, oCWPR.WParam, oCWPR.Hwnd, oCWPR.EventType, bHandled)
+                    RaiseEvent WHCALLWNDPROCRET(oCWPR.Hwnd, oCWPR.Message, oCWPR.WParam, oCWPR.LParam, oCWPR.Result, bHandled)
                     If bHandled Then
                         Return 0
                     Else
@@ -176,7 +176,7 @@ Namespace Brarevia.NetSubclass
 
                 Case HookTypeEnum.WH_DEBUG
                     Dim oD As HookChainRecord = DirectCast(Marshal.PtrToStructure(lParam, GetType(HookChainRecord)), HookChainRecord)
-                    RaiseEvent WHDEBUG(oD.Source, oD.Target, oD.WParam, oD.Hwnd, oD.Flags, bHandled)
+                    RaiseEvent WHDEBUG(oD.ThreadId, oD.InstallerThreadId, oD.WParam, oD.LParam, oD.Code, bHandled)
                     If bHandled Then
                         Return 1
                     Else
@@ -193,7 +193,7 @@ Namespace Brarevia.NetSubclass
 
                 Case HookTypeEnum.WH_GETMESSAGE
                     Dim oMSG As ExtendedHookRecord = DirectCast(Marshal.PtrToStructure(lParam, GetType(ExtendedHookRecord)), ExtendedHookRecord)
-                    RaiseEvent WHGETMESSAGE(oMSG.LParam, oMSG.Message, oMSG.WParam, oMSG.Hwnd, oMSG.Time, oMSG.Point.X, oMSG.Point.Y, bHandled)
+                    RaiseEvent WHGETMESSAGE(oMSG.Hwnd, oMSG.Message, oMSG.WParam, oMSG.LParam, oMSG.Time, oMSG.Point.X, oMSG.Point.Y, bHandled)
                     If bHandled Then
                         Return 0
                     Else
@@ -251,7 +251,7 @@ Namespace Brarevia.NetSubclass
                 Case HookTypeEnum.WH_MOUSE
                     If nCode >= 0 Then
                         Dim oMSHOOK As HookMouseRecord = DirectCast(Marshal.PtrToStructure(lParam, GetType(HookMouseRecord)), HookMouseRecord)
-                        RaiseEvent WHMOUSE(oMSHOOK.ExtraInfo, wParam.ToInt32(), oMSHOOK.Point.X, oMSHOOK.Point.Y, oMSHOOK.Flags, oMSHOOK.Time, bHandled)
+                        RaiseEvent WHMOUSE(oMSHOOK.Hwnd, wParam.ToInt32(), oMSHOOK.Point.X, oMSHOOK.Point.Y, oMSHOOK.HitTestCode, oMSHOOK.ExtraInfo, bHandled)
                         If bHandled Then
                             Return 1
                         Else

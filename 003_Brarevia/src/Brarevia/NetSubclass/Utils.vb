@@ -305,29 +305,29 @@ Public Class Utils
 
     <StructLayout(LayoutKind.Sequential)> _
     Friend Structure HookMessageRecord
-        Public Hwnd As IntPtr
+        Public LParam As IntPtr
         Public WParam As IntPtr
         Public Message As Integer
-        Public LParam As IntPtr
+        Public Hwnd As IntPtr
     End Structure
 
     <StructLayout(LayoutKind.Sequential)> _
     Friend Structure ExtendedHookRecord
-        Public LParam As IntPtr
+        Public Hwnd As IntPtr
         Public Message As Integer
         Public WParam As IntPtr
-        Public Hwnd As IntPtr
+        Public LParam As IntPtr
         Public Time As Integer
         Public Point As ScreenPoint
     End Structure
 
     <StructLayout(LayoutKind.Sequential)> _
     Friend Structure HookEventRecord
-        Public EventType As Integer
-        Public Hwnd As IntPtr
+        Public Result As Integer
+        Public LParam As IntPtr
         Public WParam As IntPtr
         Public Message As Integer
-        Public LParam As IntPtr
+        Public Hwnd As IntPtr
     End Structure
 
     <StructLayout(LayoutKind.Sequential)> _
@@ -347,11 +347,11 @@ Public Class Utils
 
     <StructLayout(LayoutKind.Sequential)> _
     Friend Structure HookChainRecord
-        Public Source As IntPtr
-        Public Target As IntPtr
-        Public Hwnd As IntPtr
+        Public ThreadId As IntPtr
+        Public InstallerThreadId As IntPtr
+        Public LParam As IntPtr
         Public WParam As IntPtr
-        Public Flags As Integer
+        Public Code As Integer
     End Structure
 
     ''' <summary>
@@ -364,9 +364,9 @@ Public Class Utils
     <StructLayout(LayoutKind.Sequential)> _
     Friend Structure HookMouseRecord
         Public Point As ScreenPoint
-        Public ExtraInfo As IntPtr
-        Public Flags As Integer
-        Public Time As Integer
+        Public Hwnd As IntPtr
+        Public HitTestCode As Integer
+        Public ExtraInfo As Integer
     End Structure
 #End Region
 
