@@ -150,7 +150,7 @@ Public Class Utils
         As Integer
     End Function
     <DllImport("User32.dll", EntryPoint:="FindWindow", CharSet:=CharSet.Auto, SetLastError:=True)> _
-    Friend Shared Function FindWindow(ByVal lpClassName As String, ByVal lpWindowMame As String) As IntPtr
+    Friend Shared Function FindWindow(ByVal lpClassName As String, ByVal lpWindowName As String) As IntPtr
     End Function
 #End Region
 
