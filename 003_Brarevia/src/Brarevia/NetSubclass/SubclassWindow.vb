@@ -45,15 +45,15 @@ End Sub
 
 <System.Diagnostics.DebuggerStepThrough()> _
 Protected Overrides Sub WndProc(ByRef m As Message)
-    Dim Handled As Boolean = _Enabled
+    Dim Watched As Boolean = _Enabled
     Dim Discard As Boolean = False
     Dim PostValue As Integer = 0
-    If Handled AndAlso _Filters.Count > 0 Then
+    If Watched AndAlso _Filters.Count > 0 Then
         ' An empty filter list lets every message through. Posted WM_NULL messages are matched on
         ' WParam, which holds the original message number.
-        Handled = If(m.Msg = Utils.WmNull, _Filters.Contains(m.WParam.ToInt32()), _Filters.Contains(m.Msg))
+        Watched = If(m.Msg = Utils.WmNull, _Filters.Contains(m.WParam.ToInt32()), _Filters.Contains(m.Msg))
     End If
-    If Handled Then
+    If Watched Then
         If m.Msg = Utils.WmNull Then
             ' Values posted back arrive here and are never passed to default handling.
             RaiseEvent MessagePosted(m.WParam.ToInt32(), m.LParam.ToInt32())
