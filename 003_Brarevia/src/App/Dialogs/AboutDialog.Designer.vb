@@ -40,7 +40,7 @@ Namespace App.Dialogs
 			'
 			Me.PicIco.Image = CType(CResource.GetObject("P000.Ico"), System.Drawing.Image)
 			Me.PicIco.Location = New System.Drawing.Point(12, 9)
-			Me.PicIco.Name = "P000.PicIco"
+			Me.PicIco.Name = "PicIco"
 			Me.PicIco.Size = New System.Drawing.Size(32, 32)
 			Me.PicIco.TabIndex = 0
 			Me.PicIco.TabStop = False
@@ -50,7 +50,7 @@ Namespace App.Dialogs
 			Me.LabVersion.AutoSize = True
 			Me.LabVersion.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!)
 			Me.LabVersion.Location = New System.Drawing.Point(51, 74)
-			Me.LabVersion.Name = "P003.LabVersion"
+			Me.LabVersion.Name = "LabVersion"
 			Me.LabVersion.Size = New System.Drawing.Size(116, 13)
 			Me.LabVersion.TabIndex = 2
 			Me.LabVersion.Text = "<Versione>"
@@ -58,7 +58,7 @@ Namespace App.Dialogs
 			'ButOK
 			'
 			Me.ButOK.Location = New System.Drawing.Point(206, 126)
-			Me.ButOK.Name = "P006.ButOK"
+			Me.ButOK.Name = "ButOK"
 			Me.ButOK.Size = New System.Drawing.Size(96, 24)
 			Me.ButOK.TabIndex = 0
 			Me.ButOK.Text = "OK"
@@ -69,7 +69,7 @@ Namespace App.Dialogs
 			Me.LabMessage.AutoSize = True
 			Me.LabMessage.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!)
 			Me.LabMessage.Location = New System.Drawing.Point(51, 93)
-			Me.LabMessage.Name = "P008.LabMessage"
+			Me.LabMessage.Name = "LabMessage"
 			Me.LabMessage.Size = New System.Drawing.Size(170, 13)
 			Me.LabMessage.TabIndex = 4
 			Me.LabMessage.Text = "<ragione sociale>"
@@ -81,7 +81,7 @@ Namespace App.Dialogs
 			Me.LabWeb.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Underline)
 			Me.LabWeb.ForeColor = System.Drawing.Color.Blue
 			Me.LabWeb.Location = New System.Drawing.Point(51, 32)
-			Me.LabWeb.Name = "P009.LabWeb"
+			Me.LabWeb.Name = "LabWeb"
 			Me.LabWeb.Size = New System.Drawing.Size(169, 13)
 			Me.LabWeb.TabIndex = 6
 			Me.LabWeb.Text = "http://www.vendor.example/"
@@ -93,7 +93,7 @@ Namespace App.Dialogs
 			Me.LabMail.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Underline)
 			Me.LabMail.ForeColor = System.Drawing.Color.Blue
 			Me.LabMail.Location = New System.Drawing.Point(51, 53)
-			Me.LabMail.Name = "P012.LabMail"
+			Me.LabMail.Name = "LabMail"
 			Me.LabMail.Size = New System.Drawing.Size(115, 13)
 			Me.LabMail.TabIndex = 7
 			Me.LabMail.Text = "E-Mail support"
@@ -103,7 +103,7 @@ Namespace App.Dialogs
 			Me.LabProduct.AutoSize = True
 			Me.LabProduct.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Bold)
 			Me.LabProduct.Location = New System.Drawing.Point(51, 9)
-			Me.LabProduct.Name = "P013.LabProduct"
+			Me.LabProduct.Name = "LabProduct"
 			Me.LabProduct.Size = New System.Drawing.Size(251, 13)
 			Me.LabProduct.TabIndex = 1
 			Me.LabProduct.Text = "<Nome Prodotto>"
@@ -125,7 +125,7 @@ Namespace App.Dialogs
 			Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedDialog
 			Me.MaximizeBox = False
 			Me.MinimizeBox = False
-			Me.Name = "C308409389a24a4dcf315d8ef37d7297e"
+			Me.Name = "AboutDialog"
 			Me.ShowIcon = False
 			Me.ShowInTaskbar = False
 			Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen
