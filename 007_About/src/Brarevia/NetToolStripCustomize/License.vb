@@ -12,7 +12,7 @@ Public NotInheritable Class License
     End Sub
 
     ''' <summary>
-    ''' Looks for a key under HKCU. No key format is known to this part, so a key found there is not
+    ''' Looks for a key under HKCU. No key format is known to this control, so a key found there is not
     ''' taken as valid either: both cases show the nag.
     ''' </summary>
     Friend Shared Sub Validate()
